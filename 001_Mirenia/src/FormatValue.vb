@@ -506,6 +506,22 @@ Partial Public Class FormatValue
 
     End Sub
 
+    ''' <summary>和暦参照用テーブルから元号情報を作る</summary>
+    ''' <remarks>Entry i of each list gives one stEraInfo; the first day comes from its yyyyMMdd integer.</remarks>
+    Private Function GetEraInfo(ByVal datJP As ArrayList, ByVal datJPS As ArrayList) As List(Of JapaneseCulture.stEraInfo)
+        Dim lstEraInfo As New List(Of JapaneseCulture.stEraInfo)
+        For i As Integer = 0 To datJP.Count - 1
+            Dim intEra As Integer() = DirectCast(datJP(i), Integer())
+            Dim stEra As New JapaneseCulture.stEraInfo
+            stEra.Number = intEra(0).ToString
+            stEra.Japanese = DirectCast(datJPS(i), String())(0)
+            stEra.Alphabetical = DirectCast(datJPS(i), String())(1)
+            stEra.FirstDate = ParseDate(IntDateSprit(intEra(1)))
+            lstEraInfo.Add(stEra)
+        Next
+        Return lstEraInfo
+    End Function
+
     ''' <summary>
     ''' eraNamesAlphabetical is filled only by GetFormatData, so call that first.
     ''' </summary>

@@ -106,6 +106,13 @@ Public Class ORMsg
             Case "Button2" : Button2.BackColor = SystemColors.Control
         End Select
     End Sub
+    ''' <summary>
+    ''' The pressed button's DialogResult (はい: Yes = 6, いいえ: No = 7) is what iMsg returns.
+    ''' </summary>
+    Private Sub Button_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        MsgT.Ans = CType(sender, Button).DialogResult
+    End Sub
+
     Private Sub ORMsg_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         '初期フォーカスの設定
         Select Case MsgT.Def_Btn

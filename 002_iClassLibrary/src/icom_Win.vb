@@ -44,7 +44,7 @@ Public Class icom_Win
         Dim Def_Btn As Byte       '既定のボタンの指定 0:なし 1:１番目のボタン 2:２番目のボタン
         Dim Icon As Byte          '表示アイコンの指定 0:無し 1:注意☆ 2:質問? 3:情報!
         Dim Clr As System.Drawing.Color   'MsgBoxの背景色
-        Dim Ans As Byte           'MsgBoxの返り値をセット 1:(OK) 2:(Yes) 3:(No)
+        Dim Ans As Byte           'MsgBoxの返り値をセット 6:(はい/OK) 7:(いいえ)
     End Structure
 
     Public Shared BCD As Barcode
