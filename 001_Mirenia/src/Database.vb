@@ -1793,8 +1793,8 @@ Public Class Database
         ' テーブル名を配列化
         ' 結果配列を初期化する
         '------------------------------------------
-        ReDim strSchemaNames(0 To strTableNames.Length)
-        ReDim bolHasTables(0 To strTableNames.Length)
+        ReDim strSchemaNames(0 To strTableNames.Length - 1)
+        ReDim bolHasTables(0 To strTableNames.Length - 1)
 
         Dim i As Integer
         ' Each requested name starts as not found with an empty schema. This is what a name

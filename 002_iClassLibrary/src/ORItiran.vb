@@ -4,6 +4,11 @@
 ''' </summary>
 Public Class ORItiran
 
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+    End Sub
+
     Private Sub ORItiran_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ListBox1.Items.AddRange(It)
         If ListBox1.Items.Count > 0 Then ListBox1.SelectedIndex = 0

@@ -260,7 +260,7 @@ Public Class icom_Win
         Dim sp As TimeSpan
 
         gAge = 0
-        If Kdate < Bdate Then
+        If DateTime.Parse(Day_Conv(Kdate, "S/")) < DateTime.Parse(Day_Conv(Bdate, "S/")) Then
             Day1 = DateTime.Parse(Day_Conv(Bdate, "S/"))
             Day2 = DateTime.Parse(Day_Conv(Kdate, "S/"))
         Else
@@ -518,7 +518,7 @@ Public Class icom_Win
     Public Shared Function BwCut(ByVal wk As String, ByVal wk2 As String, ByVal sw As Short) As String
         Dim w() As String
         BwCut = ""
-        w = wk.Split(wk2)
+        w = Split(wk, wk2)
         ' sw counts from 1, and a position past the last field gives "".
         If w.Length < sw Then
             BwCut = ""

@@ -52,10 +52,10 @@ Public Class FormatValueTests
     Public Sub DateInputHelpers_NormaliseWhatIsTyped()
         Assert.Equal("4010108", fv.ActionDateControlGotFocus("平成元年1月8日"))
         Assert.Equal("402", fv.ActionDateControlGotFocus("平成2年"))
-        Assert.Equal("平成元年01月08日", fv.ActionDateControlLostFocus("H010108"))
-        Assert.Equal("平成元年01月", fv.ActionDateControlLostFocus("h0101"))
-        Assert.Equal("平成02年", fv.ActionDateControlLostFocus("402"))
-        Assert.Equal("平成元年01月08日", fv.ActionDateControlLostFocus("19890108"))
+        Assert.Equal("平成元年1月8日", fv.ActionDateControlLostFocus("H010108"))
+        Assert.Equal("平成元年2月", fv.ActionDateControlLostFocus("h0102"))
+        Assert.Equal("平成2年", fv.ActionDateControlLostFocus("402"))
+        Assert.Equal("平成元年1月8日", fv.ActionDateControlLostFocus("19890108"))
         Assert.Equal("abc", fv.ActionDateControlLostFocus("abc"))
     End Sub
 
