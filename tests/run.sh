@@ -4,10 +4,13 @@
 cd "$(dirname "$0")/.."
 root=$PWD
 bash build.sh || exit 1
-export MONO_IOMAP=all LD_LIBRARY_PATH=$root/stubs/native/bin PATH=$root/stubs/bin:$PATH ComSpec=$root/stubs/bin/cmd
+export MONO_IOMAP=all LD_LIBRARY_PATH=$root/stubs/native/bin PATH=$root/stubs/bin:$PATH ComSpec=$root/stubs/bin/cmd FONTCONFIG_FILE=$root/stubs/fonts.conf
 work=$(mktemp -d)
 pids=()
-trap 'kill "${pids[@]}" 2>/dev/null; rm -rf "$work"' EXIT
+# The SQL_Server test restarts the stand-in through the net stand-in (which keeps its state in
+# $TMPDIR), so the restarted server is found by its command line.
+export TMPDIR=$work
+trap 'kill "${pids[@]}" 2>/dev/null; pkill -f "SqlServerStub.exe 14330"; rm -rf "$work"' EXIT
 if [ -z "$DISPLAY" ]; then
   Xvfb :97 -screen 0 1280x1024x24 -nolisten tcp & pids+=($!)
   export DISPLAY=:97

@@ -31,6 +31,8 @@ Module Program
                 Next
             End Using
             Dim listener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
+            ' A restart (the net stand-in) binds again while closed connections linger in TIME_WAIT.
+            listener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
             listener.Start()
             Do
                 Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}

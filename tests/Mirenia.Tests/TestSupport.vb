@@ -17,23 +17,25 @@ Friend Module TestSupport
         End Get
     End Property
 
-    ''' <summary>Runs one statement with the values as @p0, @p1, … and returns the rows it touched.</summary>
+    ''' <summary>An open command of one statement with the values as @p0, @p1, …</summary>
+    Private Function Command(ByVal strSql As String, ByVal values() As Object) As SqlCommand
+        Dim cmd As New SqlCommand(strSql, New SqlConnection(ConnectSql))
+        For i As Integer = 0 To values.Length - 1
+            cmd.Parameters.AddWithValue("@p" & i, values(i))
+        Next
+        cmd.Connection.Open()
+        Return cmd
+    End Function
+
+    ''' <summary>Runs one statement and returns the rows it touched.</summary>
     Friend Function Sql(ByVal strSql As String, ByVal ParamArray values() As Object) As Integer
-        Using cn As New SqlConnection(ConnectSql), cmd As New SqlCommand(strSql, cn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            cn.Open()
+        Using cmd As SqlCommand = Command(strSql, values), cn As SqlConnection = cmd.Connection
             Return cmd.ExecuteNonQuery()
         End Using
     End Function
 
     Friend Function Scalar(ByVal strSql As String, ByVal ParamArray values() As Object) As Object
-        Using cn As New SqlConnection(ConnectSql), cmd As New SqlCommand(strSql, cn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            cn.Open()
+        Using cmd As SqlCommand = Command(strSql, values), cn As SqlConnection = cmd.Connection
             Return cmd.ExecuteScalar()
         End Using
     End Function
