@@ -47,6 +47,17 @@ Public Class MonitorTests
             Assert.Equal(監視不可, f.lbl状態.Text)
             Assert.Equal("登録されている異動データ監視フォルダが存在しません。", d.Messages.Single)
         End Using
+        ' A failing statement reaches the window with the server's message and the SQL.
+        Sql("ALTER TABLE ホスト連携情報 RENAME TO ホスト連携情報_")
+        Try
+            Using d As New DialogAnswerer, f As Form監視 = Open()
+                Assert.Equal(監視不可, f.lbl状態.Text)
+                Assert.StartsWith("異動データ自動取込設定情報の取得でエラーが発生しました。" & vbCrLf, d.Messages.Single)
+                Assert.Contains("no such table: ホスト連携情報", d.Messages.Single)
+            End Using
+        Finally
+            Sql("ALTER TABLE ホスト連携情報_ RENAME TO ホスト連携情報")
+        End Try
     End Sub
 
     ''' <summary>Starts the early-voting system stand-in on the tests' database and waits for its two windows.</summary>
