@@ -60,22 +60,30 @@ Public Class MonitorTests
         End Try
     End Sub
 
-    ''' <summary>Starts the early-voting system stand-in on the tests' database and waits for its two windows.</summary>
-    Private Shared Function StartEarlyVoting() As Process
+    ''' <summary>
+    ''' Starts the early-voting system stand-in on the tests' database, waits for its two windows and
+    ''' runs the test on a started monitor window; the stand-in ends with the test.
+    ''' </summary>
+    Private Shared Sub WithEarlyVoting(ByVal test As Action(Of Form監視))
         Dim strExe As String = Path.GetFullPath(Path.Combine(Application.StartupPath, "../../../../../stubs/EarlyVoting/bin/Debug/net48/EarlyVoting.exe"))
         Dim ev As Process = Process.Start(New ProcessStartInfo("mono", """" & strExe & """ """ & ConnectSql & """") With {.UseShellExecute = False})
-        Dim objWindow As New CWindow管理
-        Assert.True(WaitFor(Function() objWindow.検索親Window("期日前投票システム", "") = 2))
-        Return ev
-    End Function
+        Try
+            Dim objWindow As New CWindow管理
+            Assert.True(WaitFor(Function() objWindow.検索親Window("期日前投票システム", "") = 2))
+            Using f As Form監視 = Open()
+                test(f)
+            End Using
+        Finally
+            ev.Kill()
+        End Try
+    End Sub
 
     <Fact>
     Public Sub DataFile_IsImportedThroughTheEarlyVotingSystem()
         Dim strSave As String = NewFolder()
         Dim strFile As String = ResetHostLink(NewFolder(), strSave)
-        Dim ev As Process = StartEarlyVoting()
-        Try
-            Using f As Form監視 = Open()
+        WithEarlyVoting(
+            Sub(f)
                 File.WriteAllLines(strFile, {"1", "2", "ERR-L 3"})
                 Assert.True(WaitFor(Function() f.lbl状態.Text <> 監視中))
                 Assert.True(WaitFor(Function() f.lbl状態.Text = 監視中, 60))
@@ -89,10 +97,7 @@ Public Class MonitorTests
                 Assert.True(WaitFor(Function() ShownIds(f).Count = 1))
                 Assert.Equal(Path.GetDirectoryName(strMoved), f.dgvログ.Rows(0).Cells(6).Value)
                 Assert.Equal({"2", "1", "0"}, {f.dgvログ.Rows(0).Cells(3).Value, f.dgvログ.Rows(0).Cells(4).Value, f.dgvログ.Rows(0).Cells(5).Value})
-            End Using
-        Finally
-            ev.Kill()
-        End Try
+            End Sub)
     End Sub
 
     <Fact>
@@ -101,17 +106,13 @@ Public Class MonitorTests
         File.WriteAllText(strBlocker, "")
         ' The save folder cannot be made under a file, so the import screen shows エラー発生.
         Dim strFile As String = ResetHostLink(NewFolder(), Path.Combine(strBlocker, "save"))
-        Dim ev As Process = StartEarlyVoting()
-        Try
-            Using f As Form監視 = Open()
+        WithEarlyVoting(
+            Sub(f)
                 File.WriteAllText(strFile, "1")
                 Assert.True(WaitFor(Function() f.lbl状態.Text = "エラーが発生したため監視を中止しました。", 60))
                 Assert.True(WaitFor(Function() Not f.tmr監視.Enabled, 5))
                 Assert.True(File.Exists(strFile))
-            End Using
-        Finally
-            ev.Kill()
-        End Try
+            End Sub)
     End Sub
 
     <Fact>
