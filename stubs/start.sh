@@ -22,10 +22,10 @@ if [ -z "$DISPLAY" ]; then
   Xvfb :95 -screen 0 1280x1024x24 -nolisten tcp & pids+=($!)
   export DISPLAY=:95
 fi
-mono stubs/SqlServer/bin/Debug/net48/SqlServerStub.exe 14330 "$run/mirenia.db" 001_Mirenia/src/Schema.sql "$run/settings.sql" & pids+=($!)
-for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
+mono stubs/SqlServer/bin/Debug/net48/SqlServerStub.exe 1433 "$run/mirenia.db" 001_Mirenia/src/Schema.sql "$run/settings.sql" & pids+=($!)
+for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
 if [ "$1" = example ]; then
-  mono examples/LibraryExample/bin/Debug/net48/LibraryExample.exe 14330
+  mono examples/LibraryExample/bin/Debug/net48/LibraryExample.exe 1433
   exit
 fi
 mono stubs/EarlyVoting/bin/Debug/net48/EarlyVoting.exe & pids+=($!)

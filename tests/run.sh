@@ -8,15 +8,15 @@ export MONO_IOMAP=all LD_LIBRARY_PATH=$root/stubs/native/bin PATH=$root/stubs/bi
 work=$(mktemp -d)
 pids=()
 # The SQL_Server test restarts the stand-in through the net stand-in (which keeps its state in
-# $TMPDIR), so the restarted server is found by its command line.
+# $TMPDIR), so the server on 1433 is ended through the net stand-in, which finds its pid by port.
 export TMPDIR=$work
-trap 'kill "${pids[@]}" 2>/dev/null; pkill -f "SqlServerStub.exe 14330"; rm -rf "$work"' EXIT
+trap 'SQLSTUB_PORT=1433 net stop MSSQLSERVER >/dev/null; kill "${pids[@]}" 2>/dev/null; rm -rf "$work"' EXIT
 if [ -z "$DISPLAY" ]; then
   Xvfb :97 -screen 0 1280x1024x24 -nolisten tcp & pids+=($!)
   export DISPLAY=:97
 fi
-mono stubs/SqlServer/bin/Debug/net48/SqlServerStub.exe 14330 "$work/test.db" 001_Mirenia/src/Schema.sql & pids+=($!)
-for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
+mono stubs/SqlServer/bin/Debug/net48/SqlServerStub.exe 1433 "$work/test.db" 001_Mirenia/src/Schema.sql & pids+=($!)
+for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
 # The runner sits beside the tests, so Application.StartupPath is the tests' folder with its Log.
 bin=tests/Mirenia.Tests/bin/Debug/net48
 cp -r "$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')"xunit.runner.console/2.9.3/tools/net48/. "$bin/"

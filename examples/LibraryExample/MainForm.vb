@@ -1,5 +1,5 @@
 ' Example of iClassLibrary and Controls: iMsg with はい/いいえ and Itiran on the SQL Server stand-in.
-' LibraryExample.exe [port]   (the stand-in's port on 127.0.0.1, 14330 when not given)
+' LibraryExample.exe [port]   (the stand-in's port on 127.0.0.1, 1433 when not given)
 Imports System.Data.SqlClient
 
 Public Class MainForm
@@ -37,7 +37,7 @@ Public Class MainForm
     <STAThread>
     Shared Sub Main(args As String())
         Application.EnableVisualStyles()
-        Application.Run(New MainForm(If(args.Length > 0, args(0), "14330")))
+        Application.Run(New MainForm(If(args.Length > 0, args(0), "1433")))
     End Sub
 
 End Class

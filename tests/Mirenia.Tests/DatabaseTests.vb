@@ -35,8 +35,9 @@ Public Class DatabaseTests
     Public Sub Settings_ComeFromTheExesConfig()
         Dim objDb As Database = Db()
         Assert.True(objDb.IsSetting())
-        Assert.Equal("127.0.0.1,14330", objDb.GetConnectionStringSql(Database.DB_MAIN).DataSource)
-        Assert.Equal("127.0.0.1,14330", objDb.GetSettingServerName())
+        Assert.Equal("127.0.0.1", objDb.GetConnectionStringSql(Database.DB_MAIN).DataSource)
+        Assert.Equal("127.0.0.1", objDb.GetSettingServerName())
+        Assert.True(objDb.Ping(objDb.GetSettingServerName(), Nothing))
         Assert.False(objDb.CanChangeToSubServer)
     End Sub
 

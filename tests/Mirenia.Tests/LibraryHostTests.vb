@@ -84,7 +84,7 @@ Public Class LibraryHostTests
         Dim strNet As String = strPath.Split(":"c).Select(Function(s) Path.Combine(s, "net")).First(AddressOf File.Exists)
         Exe(Path.Combine(strDir, "net"), "'" & strNet & "' ""$@""; rc=$?; echo ""$* $rc"" >> '" & strLog & "'; exit $rc")
         Environment.SetEnvironmentVariable("PATH", strDir & ":" & strPath)
-        Environment.SetEnvironmentVariable("SQLSTUB_PORT", "14330")   ' the net stand-in then stops only this server
+        Environment.SetEnvironmentVariable("SQLSTUB_PORT", "1433")   ' the net stand-in then stops only this server
         Try
             action()
         Finally
@@ -185,11 +185,11 @@ Public Class LibraryHostTests
 
     <Fact>
     Public Sub L12_db_open_ReadsDBtxtAndAddsTheDsn()
-        OpenDb("' 接続先", "Server=127.0.0.1,14330", "UID=sa", "PWD=sa", "SQLDB=Mirenia", "PrintDB=print.mdb")
+        OpenDb("' 接続先", "Server=127.0.0.1", "UID=sa", "PWD=sa", "SQLDB=Mirenia", "PrintDB=print.mdb")
         Assert.Equal(Application.StartupPath & "\", D.App)
-        Assert.Equal("Server=127.0.0.1,14330;UID=sa;PWD=sa;Database=Mirenia", D.MyCon)
+        Assert.Equal("Server=127.0.0.1;UID=sa;PWD=sa;Database=Mirenia", D.MyCon)
         Assert.Equal("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & D.App & "print.mdb", D.MyPrn)
-        Assert.Equal("127.0.0.1,14330", D.MyIns)
+        Assert.Equal("127.0.0.1", D.MyIns)
         Assert.StartsWith("ODBC;DSN=d_tellac;UID=sa;PWD=sa;APP=Visual Basic;DATABASE=Mirenia", D.MyODBC)
         ' Mono passes the attribute list only up to its first Chr(0): the DSN gets its Driver, not SERVER etc.
         Assert.Contains("[d_tellac]" & vbLf & "Driver=SQL Server", File.ReadAllText(OdbcIni))
@@ -274,7 +274,7 @@ Public Class LibraryHostTests
 
     <Fact>
     Public Sub SQL_Server_TakesTheDefaultServicesWithoutAnInstance_AndNeedsAServerName()
-        D.MyIns = "127.0.0.1,14330"
+        D.MyIns = "127.0.0.1"
         Assert.Equal({"stop SQLSERVERAGENT 2", "stop MSSQLSERVER 0", "start MSSQLSERVER 0", "start SQLSERVERAGENT 2"}, NetCalls(AddressOf W.SQL_Server))
         Assert.Equal(4, Scalar("SELECT COUNT(*) FROM 和暦マスタ WHERE c_key <= 4"))
         Dim captions As New List(Of String)
