@@ -10,22 +10,6 @@ Imports W = iClassLibrary.icom_Win
 ''' <summary>L1–L3, L8–L10, L12 of iClassLibrary on the stand-ins and environment that tests/run.sh sets up.</summary>
 Public Class LibraryHostTests
 
-    ''' <summary>While it lives, hands each visible form that match picks, once, to answer.</summary>
-    Private Class FormAnswerer : Implements IDisposable
-        Private ReadOnly mMatch As Func(Of Form, Boolean), mAnswer As Action(Of Form), mDone As New HashSet(Of Form)
-        Private WithEvents tmrAnswer As New Timer With {.Interval = 50, .Enabled = True}
-        Friend Sub New(match As Func(Of Form, Boolean), answer As Action(Of Form))
-            mMatch = match : mAnswer = answer
-        End Sub
-        Private Sub tmrAnswer_Tick(sender As Object, e As EventArgs) Handles tmrAnswer.Tick
-            Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso Not mDone.Contains(x) AndAlso mMatch(x))
-            If f IsNot Nothing AndAlso mDone.Add(f) Then mAnswer(f)
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            tmrAnswer.Dispose()
-        End Sub
-    End Class
-
     ''' <summary>Answers ORItiran: keeps its rows, then picks row intRow, or cancels when it is -1.</summary>
     Private Shared Function AnswerList(intRow As Integer, rows As List(Of String)) As FormAnswerer
         Return New FormAnswerer(Function(f) TypeOf f Is ORItiran,

@@ -1,6 +1,7 @@
 Imports System.Configuration
 Imports System.Data.SqlClient
 Imports System.IO
+Imports System.Linq
 Imports Mirenia
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -79,6 +80,28 @@ Friend Module TestSupport
 
 End Module
 
+''' <summary>While it lives, hands each visible form that match picks, once, to answer.</summary>
+Friend Class FormAnswerer
+    Implements IDisposable
+
+    Private ReadOnly mMatch As Func(Of Form, Boolean), mAnswer As Action(Of Form), mDone As New HashSet(Of Form)
+    Private WithEvents tmrAnswer As New Timer With {.Interval = 50, .Enabled = True}
+
+    Friend Sub New(ByVal match As Func(Of Form, Boolean), ByVal answer As Action(Of Form))
+        mMatch = match : mAnswer = answer
+    End Sub
+
+    Private Sub tmrAnswer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrAnswer.Tick
+        Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso Not mDone.Contains(x) AndAlso mMatch(x))
+        If f IsNot Nothing AndAlso mDone.Add(f) Then mAnswer(f)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        tmrAnswer.Dispose()
+    End Sub
+
+End Class
+
 ''' <summary>
 ''' While it lives, answers every message dialog (ORMsg) with button 1 (はい/OK) or 2 (いいえ) and
 ''' keeps its text.
@@ -87,27 +110,19 @@ Friend Class DialogAnswerer
     Implements IDisposable
 
     Friend ReadOnly Messages As New List(Of String)
-    Private ReadOnly mintButton As Integer
-    Private WithEvents tmrAnswer As New Timer With {.Interval = 50}
+    Private ReadOnly mAnswerer As FormAnswerer
 
     Friend Sub New(Optional ByVal intButton As Integer = 1)
-        mintButton = intButton
-        tmrAnswer.Start()
-    End Sub
-
-    Private Sub tmrAnswer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrAnswer.Tick
-        For Each objForm As Form In Application.OpenForms
-            Dim objMsg As iClassLibrary.ORMsg = TryCast(objForm, iClassLibrary.ORMsg)
-            If objMsg IsNot Nothing AndAlso objMsg.Visible Then
+        mAnswerer = New FormAnswerer(Function(f) TypeOf f Is iClassLibrary.ORMsg,
+            Sub(f)
+                Dim objMsg As iClassLibrary.ORMsg = DirectCast(f, iClassLibrary.ORMsg)
                 Messages.Add(iClassLibrary.icom_Win.MsgT.txt)
-                If mintButton = 2 Then objMsg.Button2.PerformClick() Else objMsg.Button1.PerformClick()
-                Exit For
-            End If
-        Next
+                If intButton = 2 Then objMsg.Button2.PerformClick() Else objMsg.Button1.PerformClick()
+            End Sub)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        tmrAnswer.Dispose()
+        mAnswerer.Dispose()
     End Sub
 
 End Class
