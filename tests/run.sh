@@ -17,7 +17,7 @@ if [ -z "$DISPLAY" ]; then
 fi
 mono stubs/SqlServer/bin/Debug/net48/SqlServerStub.exe 1433 "$work/test.db" 001_Mirenia/src/Schema.sql & pids+=($!)
 for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
-# The runner sits beside the tests, so Application.StartupPath is the tests' folder with its Log.
+# The runner sits beside the tests, so Application.StartupPath is the tests' folder, where the monitor makes its Log.
 bin=tests/Mirenia.Tests/bin/Debug/net48
 cp -r "$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')"xunit.runner.console/2.9.3/tools/net48/. "$bin/"
 mono "$bin/xunit.console.exe" "$bin/Mirenia.Tests.dll" -parallel none -xml "$work/result.xml"

@@ -150,6 +150,7 @@ Public Class Cホスト連携_異動データ自動取込設定
 		Dim str抽出キー As String = ""
 
 		intInd = -1
+		mobj異動データ自動取込設定 = New st異動データ自動取込設定() {}
 
 		bln戻り値 = ホスト連携情報データ検索(Me.ホスト連携情報データID, objホスト連携情報, "")
 		If bln戻り値 Then

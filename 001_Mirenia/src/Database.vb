@@ -299,7 +299,7 @@ Public Class Database
 
         Try
 
-            Select Case mKind
+            Select Case enmKind
                 Case DatabaseKind.SqlServer
                     mSql.CloseConnection(False)
 
@@ -1133,7 +1133,7 @@ Public Class Database
             ' the table is empty. The table name is inserted unquoted, so it must already be a
             ' valid identifier.
             strSql = "SELECT TOP 1 * FROM " & strTableName & ";"
-            datTable = AppGlobal.DB.GetDataTable(strSql)
+            datTable = GetDataTable(enmKind, strSql)
             For i = 0 To strColNames.Length - 1
                 ' DataColumnCollection looks names up without regard to case when there is
                 ' only one match, and returns Nothing when the column is absent.

@@ -190,8 +190,8 @@ Friend Class DatabaseOperateJet
     '***************************************************************************
     Friend Function GetDataAdapter(ByRef strSql As String) As DbDataAdapter
         Dim cmdCommand As OleDbCommand = CType(GetDataCommand(strSql), OleDbCommand)
+        ' The adapter keeps the command as its SelectCommand, so it is not disposed here.
         GetDataAdapter = CType(GetDataAdapter(cmdCommand), OleDbDataAdapter)
-        cmdCommand.Dispose()
         cmdCommand = Nothing
     End Function
     Friend Function GetDataAdapter(ByVal cmdCommand As DbCommand) As DbDataAdapter Implements IDatabaseOperate.GetDataAdapter
@@ -284,6 +284,8 @@ Friend Class DatabaseOperateJet
 
                             Thread.Sleep(500)
 
+                            objAdapter.Dispose()
+                            objResult.Dispose()
                             i += 1
                             Continue Do
                         Else

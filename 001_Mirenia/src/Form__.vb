@@ -507,6 +507,7 @@ Public Class Form監視
                 If bln時刻出力 Then
                     strLogTime = AppGlobal.Format.ToGG(Now, "yyyy/MM/dd HH:mm:ss") + vbTab
                 End If
+                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(mstrログPath))
                 ' iClassLibrary.icom_Win.icom_AppendFileを使うとShift_JISになるので、文字化けする
                 ' そのため、System.IO.FileのAppendAllTextを使用する※（書き込み元文字列＋改行コード）
                 System.IO.File.AppendAllText(mstrログPath, strLogTime & strログデータ & vbCrLf, System.Text.Encoding.UTF8)
@@ -891,6 +892,8 @@ Public Class Form監視
         Try
             ' The column holds a folder. Every file in it is opened with its associated
             ' application.
+            ' Blank filler rows hold no folder, so a double-click on one does nothing.
+            If dgvログ.CurrentRow.Cells(一覧項目.ファイル保存先).Value Is Nothing Then Exit Sub
             strPath = dgvログ.CurrentRow.Cells(一覧項目.ファイル保存先).Value.ToString
             With My.Computer.FileSystem
 

@@ -49,14 +49,14 @@ Public Class JapaneseCulture
 
     Function ParseEra2019(ByVal strDate As String) As Date
         Dim HeiseiBaseDate As Date
+        Dim intShift As Integer
         Dim dateString As String = ChangeEra2019ToHeisei(strDate)
         If dateString <> "" Then
             Try
-                ' Full-width characters are narrowed before parsing.
-                HeiseiBaseDate = DateTime.Parse(StrConv(dateString, VbStrConv.Narrow), myFormatJP)
+                HeiseiBaseDate = DateTime.Parse(toLeapHeisei(dateString, intShift), myFormatJP)
                 ' The text is parsed as a Heisei date and then shifted. With an offset of 30, era
-                ' year 2 parses as 1990 and becomes 2020.
-                ParseEra2019 = HeiseiBaseDate.AddYears(Era2019YearsFromPrevious)
+                ' year 2 parses as Heisei 4 (1992) and becomes 2020.
+                ParseEra2019 = HeiseiBaseDate.AddYears(Era2019YearsFromPrevious - intShift)
             Catch ex As Exception
                 Throw
             End Try
@@ -67,13 +67,14 @@ Public Class JapaneseCulture
     End Function
     Function TryParseEra2019(ByVal strDate As String, ByRef datDate As Date) As Boolean
         Dim HeiseiBaseDate As Date
+        Dim intShift As Integer
         Dim dateString As String = ChangeEra2019ToHeisei(strDate)
         TryParseEra2019 = False
         If dateString <> "" Then
             ' datDate is left unchanged when parsing fails.
-            TryParseEra2019 = Date.TryParse(StrConv(dateString, VbStrConv.Narrow), myFormatJP, System.Globalization.DateTimeStyles.None, HeiseiBaseDate)
+            TryParseEra2019 = Date.TryParse(toLeapHeisei(dateString, intShift), myFormatJP, System.Globalization.DateTimeStyles.None, HeiseiBaseDate)
             If TryParseEra2019 Then
-                datDate = HeiseiBaseDate.AddYears(Era2019YearsFromPrevious)
+                datDate = HeiseiBaseDate.AddYears(Era2019YearsFromPrevious - intShift)
             End If
         End If
     End Function
@@ -81,7 +82,11 @@ Public Class JapaneseCulture
         Dim wWareki As String = Nothing
         If IsEra2019Date(wDate) Then
             ' The date is shifted back into the Heisei range so the formatter emits Heisei text.
-            ' Its era name is then replaced.
+            ' Its era name is then replaced. 29 February becomes the 28th in a Heisei year that
+            ' is not a leap year, so the day fields (d, dd) then take the day itself.
+            If wDate.AddYears(Era2019YearsFromPrevious * -1).Day <> wDate.Day Then
+                strFormat = System.Text.RegularExpressions.Regex.Replace(strFormat, "(?<!d)dd?(?!d)", CStr(wDate.Day))
+            End If
             wWareki = wDate.AddYears(Era2019YearsFromPrevious * -1).ToString(strFormat, myFormatJP)
             wWareki = replaceEraNameHeiseiToEra2019(wWareki)
         Else
@@ -160,6 +165,19 @@ Public Class JapaneseCulture
                 End If
             End With
         Next
+    End Function
+    ''' <summary>
+    ''' Narrows full-width characters and moves the Heisei year by the offset's remainder over 4
+    ''' (2 for an offset of 30), so the year has the new era's leap years and 29 February parses.
+    ''' intShift receives the years moved; text without a year number after 平成 is not moved.
+    ''' </summary>
+    Private Function toLeapHeisei(ByVal dateString As String, ByRef intShift As Integer) As String
+        Dim strNarrow As String = StrConv(dateString, VbStrConv.Narrow)
+        Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(strNarrow, "^平成\s*(\d+)")
+        intShift = 0
+        If Not m.Success Then Return strNarrow
+        intShift = Era2019YearsFromPrevious Mod 4
+        Return "平成" & (CInt(m.Groups(1).Value) + intShift) & strNarrow.Substring(m.Length)
     End Function
     Private Function isEra2019Name(ByVal strDate As String, ByVal strEra As String, ByRef strHeisei As String) As Boolean
         isEra2019Name = False

@@ -67,7 +67,9 @@ Public Class ORMsg
         '  Error、Stop、Hand のいずれを指定しても同じ画像（←別画像を選択できない）
         If Pict0.Tag = "" Then
 
-            g = Pict0.CreateGraphics()
+            ' The icon is drawn into Pict0's image, so it stays when Pict0 repaints.
+            Pict0.Image = New Bitmap(Pict0.Width, Pict0.Height)
+            g = Graphics.FromImage(Pict0.Image)
             IList.Images.Add(SystemIcons.Error)
             IList.Images.Add(SystemIcons.Question)
             IList.Images.Add(SystemIcons.Exclamation)

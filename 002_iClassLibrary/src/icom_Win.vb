@@ -18,11 +18,12 @@ Public Class icom_Win
 
     Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
     Declare Function OpenProcess Lib "kernel32" (ByVal dwDesiredAccess As Integer, ByVal bInheritHandle As Integer, ByVal dwProcessId As Integer) As Integer
+    Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
 
     Public Const SC_CLOSE As Long = &HF060&
     Public Const MF_BYCOMMAND As Long = &H0&
-    Declare Function GetSystemMenu Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal bRevert As Long) As IntPtr
-    Declare Function RemoveMenu Lib "user32.dll" (ByVal hMenu As IntPtr, ByVal nPosition As Long, ByVal wFlags As Long) As Long
+    Declare Function GetSystemMenu Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal bRevert As Integer) As IntPtr
+    Declare Function RemoveMenu Lib "user32.dll" (ByVal hMenu As IntPtr, ByVal nPosition As Integer, ByVal wFlags As Integer) As Integer
 
     'Unlha32.dll
     Declare Function UnlhaCheckArchive Lib "unlha32" (ByVal szFileName As String, ByVal iMode As Integer) As Integer
@@ -137,7 +138,7 @@ Public Class icom_Win
     Public Shared Function TimeNow(ByVal cnv As String, ByVal sw As Byte) As String
 
         ' Index 0 is unused. At 9:05:07, "S" gives "0905" or "090507", "S:" gives "09:05" or
-        ' "09:05,07", and "G" gives full-width 9時5分 with 7秒 and no zero padding. Any other cnv
+        ' "09:05:07", and "G" gives full-width 9時5分 with 7秒 and no zero padding. Any other cnv
         ' returns Nothing.
         Dim bTime(3) As Short
 
@@ -153,7 +154,7 @@ Public Class icom_Win
                 If sw = 1 Then TimeNow &= Format$(bTime(3), "00")
             Case "S:"       '時:分:秒
                 TimeNow = Format$(bTime(1), "00") & ":" & Format$(bTime(2), "00")
-                If sw = 1 Then TimeNow = TimeNow & "," & Format$(bTime(3), "00")
+                If sw = 1 Then TimeNow = TimeNow & ":" & Format$(bTime(3), "00")
             Case "G"        '時分秒(ただし全角)
                 TimeNow = StrConv(bTime(1), vbWide, 0) & "時" & StrConv(bTime(2), vbWide, 0) & "分"
                 If sw = 1 Then TimeNow = TimeNow & StrConv(bTime(3), vbWide, 0) & "秒"
@@ -623,6 +624,7 @@ Public Class icom_Win
         If ReportName.Length = 0 Then
             s = iMsg("レポート名を指定して下さい。", CStr(Mate), "AcPrint", "DOK", Drawing.SystemColors.Control, FM)
             AcPrint = False
+            Exit Function
         End If
 
         Try
@@ -682,6 +684,7 @@ Public Class icom_Win
         Exit Function
 
 Err_Msg:
+        AcPrint = False
         s = iMsg(wMsg, CStr(Keikoku), Err.Description, "DOK", Drawing.SystemColors.Control, FM)
 
     End Function
@@ -716,10 +719,13 @@ Err_Msg:
         ' The dark frame is drawn first, then light lines over its top and left edges.
         Dim r As New Rectangle(1, 1, LBL.Width - 2, LBL.Height - 2)
         g.DrawRectangle(p, r)
+        p.Dispose()
 
-        e.Graphics.DrawLine(New System.Drawing.Pen(System.Drawing.SystemColors.ControlLightLight), 1, 1, LBL.Width - 1, 1)
+        p = New System.Drawing.Pen(System.Drawing.SystemColors.ControlLightLight)
+        e.Graphics.DrawLine(p, 1, 1, LBL.Width - 1, 1)
 
-        e.Graphics.DrawLine(New System.Drawing.Pen(System.Drawing.SystemColors.ControlLightLight), 1, 1, 1, LBL.Height - 1)
+        e.Graphics.DrawLine(p, 1, 1, 1, LBL.Height - 1)
+        p.Dispose()
 
     End Sub
 
@@ -961,6 +967,7 @@ Err_Msg:
         ' Returns the process id that Shell reports, so a caller can later refer to that process.
         proID = Shell(w_exe, AppWinStyle.NormalFocus)
         pHandle = OpenProcess(&H100000, True, proID)
+        CloseHandle(pHandle)
         GO_exe = proID
 
     End Function
@@ -1399,9 +1406,9 @@ Err_Msg:
                     iTxtSql = iTxtSql + 1
                     w = ""
                 Else
-                    ' Lines are joined with no line break or space, so SQL tokens that meet across
-                    ' lines need whitespace at the end or start of a line.
-                    w &= buff
+                    ' Each line keeps its line break, so tokens stay apart and a line comment ends
+                    ' with its line.
+                    w &= buff & vbCrLf
                 End If
             End If
 
@@ -1432,7 +1439,7 @@ Err_Msg:
         Dim dt As Date
 
         Day_Conv = wdstr
-        If wdstr.Trim() = "" Or wdstr Is Nothing Or cnv = "" Then Exit Function
+        If wdstr Is Nothing OrElse wdstr.Trim() = "" OrElse cnv = "" Then Exit Function
 
         ReDim wD(wdstr.Length - 1)
         Try
@@ -1623,10 +1630,10 @@ Err_Msg:
     End Function
     '元号テーブルの作成
     Public Shared Sub Mk_Gen()
-        ' The column index is the era number 1 to 4, and column 0 is unused. Rows are 0 numeric
+        ' The column index is the era number 1 to 5, and column 0 is unused. Rows are 0 numeric
         ' code, 1 start date yyyy/MM/dd, 2 kanji name, 3 letter. Columns must stay in ascending
         ' start-date order because Day_Conv searches them in that order.
-        ReDim Gen(3, 4)
+        ReDim Gen(3, 5)
         Gen(0, 1) = "1"
         Gen(1, 1) = "1868/09/08"
         Gen(2, 1) = "明治"
@@ -1643,5 +1650,9 @@ Err_Msg:
         Gen(1, 4) = "1989/01/08"
         Gen(2, 4) = "平成"
         Gen(3, 4) = "H"
+        Gen(0, 5) = "5"
+        Gen(1, 5) = "2019/05/01"
+        Gen(2, 5) = "令和"
+        Gen(3, 5) = "R"
     End Sub
 End Class

@@ -93,7 +93,7 @@ Public Class idb_Win
         Else
             sws = sws & "Trusted_Connection=no" & Chr(0)
             MyODBC = "ODBC;DSN=d_tellac;UID=" & bw(2) & ";PWD=" & bw(3) & ";APP=Visual Basic;DATABASE=" & bw(4) & _
-            ";Trusted_Connection=Yes"
+            ";Trusted_Connection=No"
         End If
         ' The attribute list is a run of null-terminated pairs. This extra Chr(0) gives the double
         ' null that ends the list, and request 4 adds it as a system DSN.
@@ -102,14 +102,11 @@ Public Class idb_Win
 
     Public Shared Function db_read(ByVal cmd As SqlClient.SqlCommand, ByVal isw As Int16) As Integer
         Dim idx As Integer = 0
-        Try
-            ' Closes slots 1 to 5 so the command's connection has no other open reader. Slots that
-            ' are Nothing throw, and those errors are ignored.
-            For i As Int16 = 1 To 5
-                idr(i).Close()
-            Next
-        Catch ex As Exception
-        End Try
+        ' Closes every slot so the command's connection has no other open reader. Slots that are
+        ' Nothing throw, and those errors are ignored.
+        For i As Int16 = 0 To 5
+            Try : idr(i).Close() : Catch ex As Exception : End Try
+        Next
         cmd.CommandText = MySql
         Try
             idr(isw) = cmd.ExecuteReader
@@ -166,6 +163,7 @@ Public Class idb_Win
             Else
                 MyTry = True
             End If
+            idx = 0
         End Try
         db_Oread = idx
     End Function
@@ -197,7 +195,7 @@ Public Class idb_Win
         Dim idx As Integer = 0
         Try
             sdr(isw).Clear()
-            adr(isw).Dispose()
+            oadr(isw).Dispose()
             odr(isw).Close()
         Catch ex As Exception
         End Try
@@ -261,7 +259,7 @@ Public Class idb_Win
     Public Shared Function db_Oput(ByVal cmd As OleDb.OleDbCommand, ByVal isw As Int16) As Int16
         Dim idw As Int16 = 0
         Try
-            idr(isw).Close()
+            odr(isw).Close()
         Catch ex As Exception
         End Try
         cmd.CommandText = MySql
@@ -328,10 +326,11 @@ Public Class idb_Win
                 idx = 0
             End If
             idr(isw).Close()
-            ' The reader is returned without a Read call, and its connection stays open, so the
-            ' caller must call Read before taking any fields.
-            idr(isw) = cmd.ExecuteReader
+            ' The reader is returned without a Read call, so the caller must call Read before
+            ' taking any fields. Its connection stays open until the reader is closed.
+            idr(isw) = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
+            con.Close()
             MessageBox.Show(ex.Message & vbCrLf & MySql)
             idx = 0
         End Try

@@ -30,11 +30,11 @@ Partial Public Class ButtonExi
 
     ''' <summary>
     ''' The designer finds this by name and writes the colour into form code only when it differs
-    ''' from SystemColors.Window.
+    ''' from SystemColors.Control.
     ''' </summary>
     Private Function ShouldSerializeBackColorFocusOn() As Boolean
 
-        Return Not (BackColorFocusOn.Equals(SystemColors.Window))
+        Return Not (BackColorFocusOn.Equals(SystemColors.Control))
 
     End Function
 
@@ -50,7 +50,7 @@ Partial Public Class ButtonExi
 
     Private Function ShouldSerializeBackColorFocusOff() As Boolean
 
-        Return Not (BackColorFocusOff.Equals(SystemColors.Window))
+        Return Not (BackColorFocusOff.Equals(SystemColors.Control))
 
     End Function
 

@@ -1,6 +1,6 @@
 /*
  * Stand-in for the kernel32 entries that iClassLibrary declares and that Mono's
- * /etc/mono/config does not map (OpenProcess, WaitForSingleObject), for running
+ * /etc/mono/config does not map (OpenProcess, WaitForSingleObject, CloseHandle), for running
  * and testing this project on Linux under Mono. Mono loads it as libkernel32.so
  * through LD_LIBRARY_PATH.
  *   gcc -shared -fPIC -o stubs/native/bin/libkernel32.so stubs/native/kernel32.c
@@ -56,4 +56,10 @@ unsigned int WaitForSingleObject(int hHandle, unsigned int dwMilliseconds)
         usleep(10000);
     }
     return WAIT_OBJECT_0;
+}
+
+/* CloseHandle(handle): a pid needs no closing. */
+int CloseHandle(int hObject)
+{
+    return hObject > 0;
 }

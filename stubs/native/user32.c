@@ -143,6 +143,6 @@ intptr_t SendMessageW(void *hWnd, unsigned int msg, intptr_t wParam, intptr_t lP
 }
 
 /* No system menu under Xvfb without a window manager: the window stands for its menu, and taking
-   Close off it succeeds. VB's Long is 64-bit. */
-void *GetSystemMenu(void *hWnd, int64_t bRevert) { return hWnd; }
-int64_t RemoveMenu(void *hMenu, int64_t position, int64_t flags) { return 1; }
+   Close off it succeeds. */
+void *GetSystemMenu(void *hWnd, int bRevert) { return hWnd; }
+int RemoveMenu(void *hMenu, int position, int flags) { return 1; }

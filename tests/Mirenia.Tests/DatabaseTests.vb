@@ -95,6 +95,9 @@ Public Class DatabaseTests
         Assert.Equal(2, objSettings.データ件数)
         Assert.Equal("b.txt", objSettings.データ(0).異動データファイル名)
         Assert.Equal("処理状態取込実行完了", objSettings(Cホスト連携_異動データ自動取込設定.取込処理状態.取込実行完了))
+        ResetHostLink()   ' a search after the patterns are gone finds none
+        Assert.True(objSettings.データ検索())
+        Assert.Equal(0, objSettings.データ件数)
 
         Dim objLogs As New Cホスト連携_異動データ自動取込ログ
         Dim log As New Cホスト連携_異動データ自動取込ログ.st異動データ自動取込ログ With {.取込ファイル保存先 = "/tmp/x", .正常件数 = 5, .登録エラー件数 = 1, .自動取込開始日時 = New Date(2025, 1, 2, 3, 4, 5), .確認状態 = "0"}

@@ -24,6 +24,19 @@ Public Class FormatValueTests
         Dim d As Date
         Assert.True(fv.TryParseDate("令和7年12月15日", d))
         Assert.Equal(New Date(2025, 12, 15), d)
+        ' 29 February of a leap year in the new era, though the Heisei year it passes through is not one;
+        ' the eras come from 和暦マスタ, as when the monitor starts.
+        If AppGlobal.DB Is Nothing Then AppGlobal.DB = New Database
+        If Not AppGlobal.DB.IsCreated Then AppGlobal.DB.CreatConnection(-1)
+        fv.GetFormatData(AppGlobal.DB)
+        Assert.Equal("令和2年2月29日", fv.ToJP(New Date(2020, 2, 29)))
+        Dim fmt As Globalization.DateTimeFormatInfo = New Globalization.CultureInfo("ja-JP").DateTimeFormat
+        fmt.Calendar = New Globalization.JapaneseCalendar
+        Dim cul As New JapaneseCulture(fmt) With {.EraInfo = New List(Of JapaneseCulture.stEraInfo) From {
+            New JapaneseCulture.stEraInfo With {.Number = "5", .Japanese = "令和", .Alphabetical = "R", .FirstDate = New Date(2019, 5, 1)}}}
+        Assert.True(cul.TryParseEra2019("令和2年2月29日", d))
+        Assert.Equal({New Date(2020, 2, 29), New Date(2020, 2, 29)}, {d, cul.ParseEra2019("R2/2/29")})
+        Assert.False(cul.TryParseEra2019("令和3年2月29日", d))
     End Sub
 
     <Fact>

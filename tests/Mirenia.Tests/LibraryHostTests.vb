@@ -161,9 +161,11 @@ Public Class LibraryHostTests
     Public Sub L10_iTxtSql_RunsEachBatchOfTheFile()
         Sql("DROP TABLE IF EXISTS lh_txt")
         Dim strFile As String = Path.Combine(NewFolder(), "batch.sql")
-        File.WriteAllLines(strFile, {"' 表を作る", "CREATE TABLE lh_txt (id INT,", " name NVARCHAR(10))", "GO", "",
-                                     "INSERT INTO lh_txt VALUES (1, N'あ'),", " (2, N'い')", "GO"}, Encoding.GetEncoding("Shift_JIS"))
+        File.WriteAllLines(strFile, {"' 表を作る", "CREATE TABLE lh_txt (id INT, -- 番号", "name NVARCHAR(10))", "GO", "",
+                                     "INSERT INTO lh_txt VALUES (1, N'あ'),", "(2, N'い')", "GO"}, Encoding.GetEncoding("Shift_JIS"))
+        D.MyTry = False   ' a failing batch fails the count below instead of showing its message
         Using cn As SqlConnection = Connect(), cmd As New SqlCommand("", cn) : Assert.Equal(2, W.iTxtSql(cmd, strFile)) : End Using
+        D.MyTry = True
         Assert.Equal("い", Scalar("SELECT name FROM lh_txt WHERE id = (SELECT COUNT(*) FROM lh_txt)"))
     End Sub
 
@@ -174,7 +176,7 @@ Public Class LibraryHostTests
         Assert.Equal("Server=127.0.0.1;UID=sa;PWD=sa;Database=Mirenia", D.MyCon)
         Assert.Equal("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & D.App & "print.mdb", D.MyPrn)
         Assert.Equal("127.0.0.1", D.MyIns)
-        Assert.StartsWith("ODBC;DSN=d_tellac;UID=sa;PWD=sa;APP=Visual Basic;DATABASE=Mirenia", D.MyODBC)
+        Assert.Equal("ODBC;DSN=d_tellac;UID=sa;PWD=sa;APP=Visual Basic;DATABASE=Mirenia;Trusted_Connection=No", D.MyODBC)
         ' Mono passes the attribute list only up to its first Chr(0): the DSN gets its Driver, not SERVER etc.
         Assert.Contains("[d_tellac]" & vbLf & "Driver=SQL Server", File.ReadAllText(OdbcIni))
         Using cn As New SqlConnection(D.MyCon) : cn.Open() : End Using
@@ -243,17 +245,18 @@ Public Class LibraryHostTests
     Public Sub AcPrint_WithoutANameOrReportData_StartsTellaclpAndReportsTheFailure()
         NewSencom("'R2', '1W', '', '1'")
         D.App = NewFolder() : W.mFonts = "F"
-        Dim strName As String = ""
+        Dim strName As String = "", strIni As String = Path.Combine(D.App, "PRINT.ini")
         Using cn As SqlConnection = Connect(), cmd As New SqlCommand("", cn), caller As New Form, d As New DialogAnswerer
-            ' A missing name is reported and gives False, yet the print still goes on.
+            ' A missing name is reported and gives False, and nothing is printed.
             Assert.False(W.AcPrint(strName, 1, New Process, caller, cmd))
-            Assert.Equal({"レポート名を指定して下さい。", "帳票exe の起動に失敗しました。"}, d.Messages)
+            Assert.Equal({"レポート名を指定して下さい。"}, d.Messages)
+            Assert.False(File.Exists(strIni))
             ' Without c_data the name stays and the launcher is tellaclp.mdb, whatever c_skey says.
             strName = "R2"
-            Assert.True(W.AcPrint(strName, 1, New Process, caller, cmd))
-            Assert.Equal("帳票exe の起動に失敗しました。", d.Messages(2))
+            Assert.False(W.AcPrint(strName, 1, New Process, caller, cmd))
+            Assert.Equal("帳票exe の起動に失敗しました。", d.Messages(1))
         End Using
-        Assert.Equal({"1", "R2", "F"}, File.ReadAllLines(Path.Combine(D.App, "PRINT.ini"), Encoding.Default))
+        Assert.Equal({"1", "R2", "F"}, File.ReadAllLines(strIni, Encoding.Default))
     End Sub
 
     <Fact>
@@ -311,6 +314,16 @@ Public Class LibraryHostTests
             Assert.Equal(2, D.db_read1(3))                        ' its reader is before the first row
             Assert.True(D.idr(3).Read() AndAlso D.idr(3)("id") = 1)
             D.idr(3).Close()
+            ' A reader left open in slot 0 on the command's connection is closed before the next query.
+            Assert.Equal(2, D.db_read(cmd, 0))
+            D.MyTry = False
+            Assert.Equal(2, D.db_read(cmd, 1))
+            ' db_read1's connection goes with its reader, so one pooled connection serves call after call.
+            D.MyCon = ConnectSql & ";Max Pool Size=1;Connect Timeout=2"
+            For i As Integer = 1 To 2
+                Assert.Equal(2, D.db_read1(3)) : D.idr(3).Close()
+            Next
+            D.MyTry = True
             ' With MyTry off one failure passes silently: a reader turns MyTry back on, a writer does not.
             D.MyTry = False : D.MySql = "SELECT * FROM lh_none"
             Assert.True(D.db_read(cmd, 1) = 0 AndAlso D.MyTry)

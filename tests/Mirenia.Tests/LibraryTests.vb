@@ -128,6 +128,12 @@ Public Class LibraryTests
         b.Fire("Leave") : Assert.Equal(Color.Gray, b.BackColor)   ' even though it still has focus
         b.Fire("Move") : Assert.Equal(Color.Yellow, b.BackColor)
         b.Fire("Lost") : Assert.Equal(Color.Gray, b.BackColor)
+        ' The designer writes a colour into the form's code only when it differs from the starting SystemColors.Control.
+        Dim props As ComponentModel.PropertyDescriptorCollection = ComponentModel.TypeDescriptor.GetProperties(b)
+        For Each strName As String In {"BackColorFocusOn", "BackColorFocusOff"}
+            props(strName).SetValue(b, SystemColors.Window) : Assert.True(props(strName).ShouldSerializeValue(b))
+            props(strName).SetValue(b, SystemColors.Control) : Assert.False(props(strName).ShouldSerializeValue(b))
+        Next
     End Sub
 
     <Fact>
@@ -181,7 +187,7 @@ Public Class LibraryTests
         Do
             t = Date.Now : s1 = W.TimeNow("S:", 1) : s2 = W.TimeNow("G", 0)
         Loop While Date.Now.ToString("HHmmss") <> t.ToString("HHmmss")
-        Assert.Equal(t.ToString("HH:mm") & "," & t.ToString("ss"), s1)
+        Assert.Equal(t.ToString("HH:mm:ss"), s1)
         Assert.Equal(Wide(t.Hour) & "時" & Wide(t.Minute) & "分", s2)
         Assert.Null(W.TimeNow("X", 1))
         Assert.Equal({"09:00:00", "09:30:15", "093015", ""},   ' "S" goes through the culture's long time (invariant: HH:mm:ss)
@@ -217,6 +223,8 @@ Public Class LibraryTests
                      {W.Day_Conv("H010108", "G/"), W.Day_Conv("H010108", "G."), W.Day_Conv("H010108", "W"),
                       W.Day_Conv("H010108", "W."), W.Day_Conv("H010108", "S."), W.Day_Conv("H010108", "X")})
         Assert.Equal({" ", "H010108"}, {W.Day_Conv(" ", "S"), W.Day_Conv("H010108", "")})
+        Assert.Equal("R010501", W.Day_Conv("20190501", "G"))   ' the era after 平成 (before it, its input shows a dialog)
+        Assert.Equal({"20200229", "令和2年2月29日", "5020229"}, {W.Day_Conv("R020229", "S"), W.Day_Conv("令和2年2月29日", "W"), W.Day_Conv("2020/02/29", "N")})
     End Sub
 
     <Fact>

@@ -82,6 +82,8 @@ Public Class MonitorTests
     Public Sub DataFile_IsImportedThroughTheEarlyVotingSystem()
         Dim strSave As String = NewFolder()
         Dim strFile As String = ResetHostLink(NewFolder(), strSave)
+        ' The monitor makes its Log folder when it writes the first line.
+        If Directory.Exists(Path.Combine(Application.StartupPath, "Log")) Then Directory.Delete(Path.Combine(Application.StartupPath, "Log"), True)
         WithEarlyVoting(
             Sub(f)
                 File.WriteAllLines(strFile, {"1", "2", "ERR-L 3"})
