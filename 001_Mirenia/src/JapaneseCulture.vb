@@ -84,10 +84,11 @@ Public Class JapaneseCulture
             ' The date is shifted back into the Heisei range so the formatter emits Heisei text.
             ' Its era name is then replaced. 29 February becomes the 28th in a Heisei year that
             ' is not a leap year, so the day fields (d, dd) then take the day itself.
-            If wDate.AddYears(Era2019YearsFromPrevious * -1).Day <> wDate.Day Then
+            Dim HeiseiBaseDate As Date = wDate.AddYears(Era2019YearsFromPrevious * -1)
+            If HeiseiBaseDate.Day <> wDate.Day Then
                 strFormat = System.Text.RegularExpressions.Regex.Replace(strFormat, "(?<!d)dd?(?!d)", CStr(wDate.Day))
             End If
-            wWareki = wDate.AddYears(Era2019YearsFromPrevious * -1).ToString(strFormat, myFormatJP)
+            wWareki = HeiseiBaseDate.ToString(strFormat, myFormatJP)
             wWareki = replaceEraNameHeiseiToEra2019(wWareki)
         Else
             wWareki = wDate.ToString(strFormat, myFormatJP)
