@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Mirenia
 
-''' <summary>M1–M5 and M8: Database and the host-link records against the SQL Server stand-in.</summary>
+''' <summary>Database and the host-link records against the SQL Server stand-in.</summary>
 Public Class DatabaseTests
 
     Private Shared Function Db() As Database

@@ -1,6 +1,6 @@
 Imports Mirenia
 
-''' <summary>M6 / M7: era dates and date input helpers of FormatValue.</summary>
+''' <summary>Era dates and date input helpers of FormatValue.</summary>
 Public Class FormatValueTests
 
     Private ReadOnly fv As FormatValue = AppGlobal.Format

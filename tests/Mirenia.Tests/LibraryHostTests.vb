@@ -7,7 +7,7 @@ Imports iClassLibrary
 Imports D = iClassLibrary.idb_Win
 Imports W = iClassLibrary.icom_Win
 
-''' <summary>L1–L3, L8–L10, L12 of iClassLibrary on the stand-ins and environment that tests/run.sh sets up.</summary>
+''' <summary>iClassLibrary's dialogs, reports, processes and database helpers on the stand-ins and environment that tests/run.sh sets up.</summary>
 Public Class LibraryHostTests
 
     ''' <summary>Answers ORItiran: keeps its rows, then picks row intRow, or cancels when it is -1.</summary>
@@ -80,7 +80,7 @@ Public Class LibraryHostTests
 
     ' ---- one example per job ----
     <Fact>
-    Public Sub L1_iMsg_ReturnsThePressedButton()
+    Public Sub iMsg_ReturnsThePressedButton()
         Using caller As New Form
             caller.Show()
             For Each c In {Tuple.Create(1, CStr(W.Situmon + 4), 6S), Tuple.Create(2, CStr(W.Situmon + 4), 7S), Tuple.Create(1, CStr(W.Tuuti), 6S)}
@@ -93,7 +93,7 @@ Public Class LibraryHostTests
     End Sub
 
     <Fact>
-    Public Sub L2_Itiran_ReturnsTheChosenRowsTextAndKey()
+    Public Sub Itiran_ReturnsTheChosenRowsTextAndKey()
         Dim rows As New List(Of String), strKey As String = Nothing
         Using cn As SqlConnection = Connect(), cmd As New SqlCommand("", cn), caller As New Form, a As FormAnswerer = AnswerList(1, rows)
             caller.Show()
@@ -105,7 +105,7 @@ Public Class LibraryHostTests
     End Sub
 
     <Fact>
-    Public Sub L3_AcPrint_WritesPrintIniAndStartsTheReport()
+    Public Sub AcPrint_WritesPrintIniAndStartsTheReport()
         Dim strApp As String = NewFolder(), strMarker As String = Path.Combine(strApp, "started"), strName As String = "R1"
         Exe(Path.Combine(strApp, "report.sh"), "touch '" & strMarker & "'")
         NewSencom("'R1', '1W', 'report.sh', '1'")
@@ -119,7 +119,7 @@ Public Class LibraryHostTests
     End Sub
 
     <Fact>
-    Public Sub L8_StartsProgramsCommandsAndOfficeFiles()
+    Public Sub Processes_StartProgramsCommandsAndOfficeFiles()
         Dim strDir As String = NewFolder(), strLog As String = Path.Combine(strDir, "stubs.log"), strMarker As String = Path.Combine(strDir, "go2")
         ' GO_exe gives the started program's pid; Process_Clear ends every process of that name (a
         ' copy of sleep with a name of its own, so that it ends nothing else).
@@ -149,7 +149,7 @@ Public Class LibraryHostTests
     End Sub
 
     <Fact>
-    Public Sub L9_SQL_Server_RestartsTheServerKeepingItsData()
+    Public Sub SQL_Server_RestartsTheServerKeepingItsData()
         Sql("DROP TABLE IF EXISTS lh_restart") : Sql("CREATE TABLE lh_restart (v INT)") : Sql("INSERT INTO lh_restart VALUES (7)")
         D.MyIns = "127.0.0.1\INST"
         ' The Agent has no stand-in, so its net commands fail (2); the engine's succeed (0).
@@ -158,7 +158,7 @@ Public Class LibraryHostTests
     End Sub
 
     <Fact>
-    Public Sub L10_iTxtSql_RunsEachBatchOfTheFile()
+    Public Sub iTxtSql_RunsEachBatchOfTheFile()
         Sql("DROP TABLE IF EXISTS lh_txt")
         Dim strFile As String = Path.Combine(NewFolder(), "batch.sql")
         File.WriteAllLines(strFile, {"' 表を作る", "CREATE TABLE lh_txt (id INT, -- 番号", "name NVARCHAR(10))", "GO", "",
@@ -170,7 +170,7 @@ Public Class LibraryHostTests
     End Sub
 
     <Fact>
-    Public Sub L12_db_open_ReadsDBtxtAndAddsTheDsn()
+    Public Sub db_open_ReadsDBtxtAndAddsTheDsn()
         OpenDb("' 接続先", "Server=127.0.0.1", "UID=sa", "PWD=sa", "SQLDB=Mirenia", "PrintDB=print.mdb")
         Assert.Equal(Application.StartupPath & "\", D.App)
         Assert.Equal("Server=127.0.0.1;UID=sa;PWD=sa;Database=Mirenia", D.MyCon)

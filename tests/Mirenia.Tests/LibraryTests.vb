@@ -6,7 +6,7 @@ Imports System.Text
 Imports Controls
 Imports W = iClassLibrary.icom_Win
 
-''' <summary>L4–L7, L11 of iClassLibrary (icom_Win's Shared helpers) and C1 / C2 of Controls.</summary>
+''' <summary>iClassLibrary's text, number, date, ini-file and control helpers (icom_Win's Shared helpers), and the controls of Controls.</summary>
 Public Class LibraryTests
 
     Private Shared ReadOnly SJis As Encoding = Encoding.GetEncoding("Shift_JIS")
@@ -50,7 +50,7 @@ Public Class LibraryTests
 
     ' ---- one example per job ----
     <Fact>
-    Public Sub L4_TextHelpers()
+    Public Sub TextHelpers()
         Assert.Equal("ab", W.iLeft("abcde", 2))
         Assert.Equal("de", W.iRight("abcde", 2))
         Assert.Equal("b", W.BwCut("a,b,c", ",", 2))
@@ -66,7 +66,7 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub L5_NumberHelpers()
+    Public Sub NumberHelpers()
         Assert.Equal("二十三", W.KanNo("23"))
         W.Kins(0) = 16789
         W.iKin()
@@ -79,7 +79,7 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub L6_DateTimeHelpers()
+    Public Sub DateTimeHelpers()
         Dim t As Date, s As String
         Do
             t = Date.Now : s = W.TimeNow("S", 1)
@@ -96,7 +96,7 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub L7_IniFiles()
+    Public Sub IniFiles()
         Dim f As String = IniFile("Key=old", "名前:山田")
         W.INF_Put(f, "Key", "new")
         Assert.Equal("new", W.INF_Get(f, "Key"))
@@ -105,7 +105,7 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub L11_ControlsByNameAndLabelPaint()
+    Public Sub ControlsByNameAndLabelPaint()
         Dim fm As New NamedForm
         Dim arr As TextBox() = W.GetControlArrayByName(fm, "Name")   ' Name3 is missing, so Name4 is not reached
         Assert.Equal(New TextBox() {fm.Name1, fm.Name2}, arr)
@@ -122,7 +122,7 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub C1_ButtonExiFocusAndHoverColours()
+    Public Sub ButtonExi_FocusAndHoverColours()
         Dim b As New TestButton With {.BackColorFocusOn = Color.Yellow, .BackColorFocusOff = Color.Gray}
         b.Fire("Got") : Assert.Equal(Color.Yellow, b.BackColor)
         b.Fire("Leave") : Assert.Equal(Color.Gray, b.BackColor)   ' even though it still has focus
@@ -137,7 +137,7 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub C2_TextBoxExFocusColour()
+    Public Sub TextBoxEx_FocusColour()
         Using fm As New Form, t As New TextBoxEx With {.BackColor = Color.LightBlue, .BackColorFocusOn = Color.Yellow}, o As New TextBox With {.Top = 40}
             fm.Controls.AddRange({t, o})
             fm.Show()

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Diagnostics
 Imports Mirenia
 
-''' <summary>P1, P3–P6: the monitor window Form監視 against the SQL Server stand-in.</summary>
+''' <summary>The monitor window Form監視 against the SQL Server stand-in.</summary>
 Public Class MonitorTests
 
     Private Const 監視中 As String = "異動データファイルの監視中です。"
