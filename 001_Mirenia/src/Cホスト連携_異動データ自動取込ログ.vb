@@ -62,11 +62,7 @@ Public Class Cホスト連携_異動データ自動取込ログ
     ''' <remarks></remarks>
     Friend ReadOnly Property データ件数() As Integer
         Get
-            Dim intReturn As Integer
-
-            intReturn = mlstデータ.Count
-
-            Return intReturn
+            Return mlstデータ.Count
         End Get
     End Property
 
@@ -79,11 +75,7 @@ Public Class Cホスト連携_異動データ自動取込ログ
     ''' <remarks></remarks>
     Default Friend ReadOnly Property データ(ByVal intIndex As Integer) As st異動データ自動取込ログ
         Get
-            Dim objReturn As st異動データ自動取込ログ
-
-            objReturn = mlstデータ.Item(intIndex)
-
-            Return objReturn
+            Return mlstデータ.Item(intIndex)
         End Get
     End Property
 #End Region
@@ -149,10 +141,10 @@ Public Class Cホスト連携_異動データ自動取込ログ
                     objログ = Nothing
                     objログ.データID = str抽出キー
                 End If
-                ' c_skey is text converted to Integer here, so "1" and "001" both match Case 1.
+                ' c_skey is text converted to Integer here, so "1" and "001" both match グループ1.
                 int項目ID = objホスト連携情報Item.c_skey
                 Select Case int項目ID
-                    Case 1
+                    Case データ項目ID.グループ1
                         objログ.取込ファイル保存先 = objホスト連携情報Item.c_data
                         objログ.処理結果 = objホスト連携情報Item.c_ad1
                         AppGlobal.Format.TryParseInteger(objホスト連携情報Item.c_wk, objログ.正常件数)
@@ -226,7 +218,6 @@ Public Class Cホスト連携_異動データ自動取込ログ
                                                    ByRef int処理件数 As Integer) As Boolean
         Dim bln戻り値 As Boolean = False
         Dim str更新SQL As String = ""
-        Dim str更新内容 As String = ""
 
         int処理件数 = 0
         For intInd As Integer = 0 To lst確認状態.Count - 1
@@ -306,9 +297,7 @@ Public Class Cホスト連携_異動データ自動取込ログ
                                    ByRef obj登録データ As st異動データ自動取込ログ) As Boolean
 
         Dim bln戻り値 As Boolean = True
-        Dim bln処理結果 As Boolean = False
         Dim strkey As String = ""
-        Dim str失敗データ As String = ""
         Dim int処理件数 As Integer = 0
 
         If bln戻り値 Then
@@ -329,7 +318,7 @@ Public Class Cホスト連携_異動データ自動取込ログ
 
                 ' ToString("d") writes "1" without padding, which is the value the 確認状態 update
                 ' matches.
-                objホスト連携情報(intInd).c_skey = CType(データ項目ID.グループ1, Integer).ToString("d")
+                objホスト連携情報(intInd).c_skey = データ項目ID.グループ1.ToString("d")
                 objホスト連携情報(intInd).c_data = obj登録データ.取込ファイル保存先
                 objホスト連携情報(intInd).c_ad1 = obj登録データ.処理結果
                 objホスト連携情報(intInd).c_wk = obj登録データ.正常件数.ToString

@@ -102,9 +102,7 @@ Public Class Cホスト連携_異動データ自動取込設定
 	''' <remarks></remarks>
 	Friend ReadOnly Property データ件数() As Integer
 		Get
-			Dim intReturn As Integer
-			intReturn = UBound(mobj異動データ自動取込設定) + 1
-			Return intReturn
+			Return UBound(mobj異動データ自動取込設定) + 1
 		End Get
 	End Property
 
@@ -117,11 +115,7 @@ Public Class Cホスト連携_異動データ自動取込設定
 	''' <remarks></remarks>
 	Friend ReadOnly Property データ(ByVal intIndex As Integer) As st異動データ自動取込設定
 		Get
-			Dim objReturn As st異動データ自動取込設定
-
-			objReturn = mobj異動データ自動取込設定(intIndex)
-
-			Return objReturn
+			Return mobj異動データ自動取込設定(intIndex)
 		End Get
 	End Property
 
@@ -144,7 +138,6 @@ Public Class Cホスト連携_異動データ自動取込設定
 		Dim bln戻り値 As Boolean
 		Dim int項目ID As Integer
 		Dim intInd As Integer
-		Dim int項目Ind As Integer
 		Dim objホスト連携情報() As Cホスト連携管理2.stホスト連携情報 = Nothing
 		Dim str変換value As String
 		Dim str抽出キー As String = ""
@@ -155,31 +148,30 @@ Public Class Cホスト連携_異動データ自動取込設定
 		bln戻り値 = ホスト連携情報データ検索(Me.ホスト連携情報データID, objホスト連携情報, "")
 		If bln戻り値 Then
 			For int取得Ind As Integer = 0 To objホスト連携情報.GetUpperBound(0)
-				int項目Ind = int取得Ind
-				If str抽出キー <> objホスト連携情報(int項目Ind).c_key.Trim() Then
-					str抽出キー = objホスト連携情報(int項目Ind).c_key.Trim()
+				If str抽出キー <> objホスト連携情報(int取得Ind).c_key.Trim() Then
+					str抽出キー = objホスト連携情報(int取得Ind).c_key.Trim()
 					intInd = intInd + 1
 					ReDim Preserve mobj異動データ自動取込設定(intInd)
 					mobj異動データ自動取込設定(intInd).設定パターン番号 = str抽出キー
 				End If
 				' c_skey is stored padded, as in "001", and the Integer conversion drops the
 				' zeros.
-				int項目ID = objホスト連携情報(int項目Ind).c_skey
-				str変換value = objホスト連携情報(int項目Ind).c_data
+				int項目ID = objホスト連携情報(int取得Ind).c_skey
+				str変換value = objホスト連携情報(int取得Ind).c_data
 				Select Case int項目ID
-					Case 1
+					Case データ項目ID.異動データファイル名
 						mobj異動データ自動取込設定(intInd).異動データファイル名 = str変換value
-					Case 2
+					Case データ項目ID.異動データ監視フォルダ
 						mobj異動データ自動取込設定(intInd).異動データ監視フォルダ = str変換value
-					Case 3
+					Case データ項目ID.異動データ保存先フォルダ
 						mobj異動データ自動取込設定(intInd).異動データ保存先フォルダ = str変換value
-					Case 4
+					Case データ項目ID.実行バッチパターン番号
 						mobj異動データ自動取込設定(intInd).実行バッチパターン番号 = str変換value
-					Case 5
+					Case データ項目ID.取込対象執行日
 						mobj異動データ自動取込設定(intInd).取込対象執行日 = str変換value
-					Case 6
+					Case データ項目ID.取込対象名簿区分
 						mobj異動データ自動取込設定(intInd).取込対象名簿区分 = str変換value
-					Case 7
+					Case データ項目ID.使用レイアウト番号
 						mobj異動データ自動取込設定(intInd).使用レイアウト番号 = str変換value
 				End Select
 			Next int取得Ind
@@ -246,9 +238,7 @@ Public Class Cホスト連携_異動データ自動取込設定
 								   ByRef obj異動データ自動取込設定 As st異動データ自動取込設定) As Boolean
 
 		Dim bln戻り値 As Boolean = True
-		Dim bln処理結果 As Boolean = False
 		Dim strkey As String = ""
-		Dim str失敗データ As String = ""
 		Dim int処理件数 As Integer = 0
 
 		' An empty pattern number gets max + 1 as a 5-digit key, so "00007" becomes "00008". An
@@ -267,29 +257,29 @@ Public Class Cホスト連携_異動データ自動取込設定
 			With obj異動データ自動取込設定
 				' 項目最大 is 7, so indices 0 to 6 give one row per item. A new item needs both an
 				' enum value and a Case below.
-				Dim objホスト連携情報(CType(データ項目ID.項目最大, Integer) - 1) As stホスト連携情報
+				Dim objホスト連携情報(データ項目ID.項目最大 - 1) As stホスト連携情報
 				Dim intInd As Integer = 0
 
-				For int項目取得 As Integer = 1 To CType(データ項目ID.項目最大, Integer)
+				For int項目取得 As Integer = 1 To データ項目ID.項目最大
 					intInd = int項目取得 - 1
 					objホスト連携情報(intInd).c_key = obj異動データ自動取込設定.設定パターン番号
 					' Three-digit text, from "001" to "007".
 					objホスト連携情報(intInd).c_skey = int項目取得.ToString.PadLeft(3, "0"c)
 
 					Select Case int項目取得
-						Case 1
+						Case データ項目ID.異動データファイル名
 							objホスト連携情報(intInd).c_data = obj異動データ自動取込設定.異動データファイル名
-						Case 2
+						Case データ項目ID.異動データ監視フォルダ
 							objホスト連携情報(intInd).c_data = obj異動データ自動取込設定.異動データ監視フォルダ
-						Case 3
+						Case データ項目ID.異動データ保存先フォルダ
 							objホスト連携情報(intInd).c_data = obj異動データ自動取込設定.異動データ保存先フォルダ
-						Case 4
+						Case データ項目ID.実行バッチパターン番号
 							objホスト連携情報(intInd).c_data = obj異動データ自動取込設定.実行バッチパターン番号
-						Case 5
+						Case データ項目ID.取込対象執行日
 							objホスト連携情報(intInd).c_data = obj異動データ自動取込設定.取込対象執行日
-						Case 6
+						Case データ項目ID.取込対象名簿区分
 							objホスト連携情報(intInd).c_data = obj異動データ自動取込設定.取込対象名簿区分
-						Case 7
+						Case データ項目ID.使用レイアウト番号
 							objホスト連携情報(intInd).c_data = obj異動データ自動取込設定.使用レイアウト番号
 					End Select
 

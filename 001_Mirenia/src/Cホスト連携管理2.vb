@@ -67,7 +67,6 @@ Public Class Cホスト連携管理2
 		' on entry.
 		Dim bln戻り値 As Boolean = False
 		Dim str追加SQL As String = ""
-		Dim str追加内容 As String = ""
 
 		int処理件数 = 0
 		For intInd As Integer = 0 To objホスト連携情報.GetUpperBound(0)
@@ -163,7 +162,6 @@ Public Class Cホスト連携管理2
 									   ByRef objホスト連携情報() As stホスト連携情報, _
 									   Optional ByVal strWhere As String = "") As Boolean
 		Dim bln戻り値 As Boolean = False
-		Dim objデータReader As IDataReader
 		Dim strSQL As String = ""
 		Dim intInd As Integer
 		Dim drow As DataRow

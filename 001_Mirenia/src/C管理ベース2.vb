@@ -33,8 +33,8 @@ Public Class C管理ベース2
 
         objTransaction = AppGlobal.DB.GetDataTransaction(System.Data.IsolationLevel.Serializable)
         objCommand = AppGlobal.DB.GetDataCommand()
-        For intへんすう As Integer = 0 To objTransaction.Length - 1
-            objCommand(intへんすう).Transaction = objTransaction(intへんすう)
+        For intInd As Integer = 0 To objTransaction.Length - 1
+            objCommand(intInd).Transaction = objTransaction(intInd)
         Next
 
     End Sub
