@@ -95,11 +95,9 @@ Public Class Form監視
         Dim blnResult As Boolean
         Dim enm新状態 As 状態Enum
         Dim intInterval As Integer
-        Dim strStateLog As String
 
         Dim int画面数 As Integer
 
-        strStateLog = "" & Now.ToLongTimeString & " " & menm状態.ToString
         blnResult = False
         ' The timer is stopped before the step and restarted at the end with intInterval, so a
         ' slow step never overlaps the next tick. Leaving intInterval at 0 ends polling until the
@@ -212,8 +210,6 @@ Public Class Form監視
         If intInterval > 0 Then
             タイマー開始(intInterval)
         End If
-        strStateLog = strStateLog & " → " & Now.ToLongTimeString & " " & menm状態.ToString
-
     End Sub
 
 
@@ -282,7 +278,6 @@ Public Class Form監視
 
         DebugWriteLine("Function Start 取込側異動データ自動取込画面実行")
 
-        int検索数 = 0
         int検索数 = mobjWindow管理.検索子Window(mc異動データ自動取込画面名, mc自動更新実行ボタン名, "")
 
         strテキスト = ログ付加情報("ボタン検索「自動更新実行」 検索数 = " & int検索数.ToString)
@@ -427,7 +422,6 @@ Public Class Form監視
 
         Dim int親Window数 As Integer = 0
         Dim int子Window数 As Integer = 0
-        int子Window数 = 0
         int親Window数 = 取込側表示画面数取得()
         DebugWriteLine(vbTab & "int親Window数：" & int親Window数.ToString)
         Select Case int親Window数
@@ -452,12 +446,11 @@ Public Class Form監視
     ' ###################
     ' 各種表示
     ' ###################
-    ' Eroor時表示メソッド
+    ' Error時表示メソッド
     ' さらにログ出力を行う
     Private Sub Error表示(ByVal strメッセージ As String, _
         Optional ByRef ex As System.Exception = Nothing, _
         Optional ByVal strSql As String = "")
-        Dim shtResult As Short
         Dim strErrMsg As String
 
         strErrMsg = strメッセージ
@@ -470,18 +463,17 @@ Public Class Form監視
         ログ出力(strErrMsg)
         ' The message is written to the log before the dialog is shown, so it is recorded even
         ' while the dialog stays open.
-        shtResult = iClassLibrary.icom_Win.iMsg(strErrMsg, CStr(10), Text, "DOK", iClassLibrary.icom_Win.Col, Me)
+        iClassLibrary.icom_Win.iMsg(strErrMsg, CStr(iClassLibrary.icom_Win.Keikoku), Text, "DOK", iClassLibrary.icom_Win.Col, Me)
     End Sub
 
     Private Sub Information表示(ByVal strメッセージ As String)
-        Dim shtResult As Short
-        shtResult = iClassLibrary.icom_Win.iMsg(strメッセージ, CStr(40), Text, "DOK", iClassLibrary.icom_Win.Col, Me)
+        iClassLibrary.icom_Win.iMsg(strメッセージ, CStr(iClassLibrary.icom_Win.Tuuti), Text, "DOK", iClassLibrary.icom_Win.Col, Me)
     End Sub
 
     Private Function Question表示(ByVal strメッセージ As String) As Boolean
         Dim shtResult As Short
-        shtResult = iClassLibrary.icom_Win.iMsg(strメッセージ, CStr(24), Text, "DNO", iClassLibrary.icom_Win.Col, Me)
-        Return (shtResult = 6)
+        shtResult = iClassLibrary.icom_Win.iMsg(strメッセージ, CStr(iClassLibrary.icom_Win.Situmon + 4), Text, "DNO", iClassLibrary.icom_Win.Col, Me)
+        Return (shtResult = DialogResult.Yes)
     End Function
 
     Private Sub DebugWriteLine(ByVal strメッセージ As String)
@@ -587,9 +579,9 @@ Public Class Form監視
 
     End Sub
 
-    Private Function ログ付加情報(ByVal 監視開始 As String) As String
+    Private Function ログ付加情報(ByVal str付加情報 As String) As String
         ' The detail starts on a new line indented by two tabs under the timestamped entry.
-        Return vbCrLf & vbTab & vbTab & 監視開始
+        Return vbCrLf & vbTab & vbTab & str付加情報
     End Function
 
     ''' <summary>
@@ -829,8 +821,8 @@ Public Class Form監視
         With dgvログ
             For int行インデックス As Integer = 0 To .Rows.Count - 1
                 With .Rows(int行インデックス)
-                    ' Column 0 is データID. Rows without it are filler rows.
-                    If Not IsNothing(.Cells(0).Value) Then
+                    ' Rows without a データID are filler rows.
+                    If Not IsNothing(.Cells(一覧項目.データID).Value) Then
                         .Cells(一覧項目.確認).Value = bln確認
                     End If
                 End With
@@ -839,8 +831,7 @@ Public Class Form監視
     End Sub
 
     Private Sub btn履歴表示_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn履歴表示.Click
-        Dim blnResult As Boolean = True
-        blnResult = 自動取込履歴表示()
+        自動取込履歴表示()
     End Sub
 
     Private Function 自動取込履歴表示() As Boolean
