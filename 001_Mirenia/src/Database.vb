@@ -138,9 +138,9 @@ Public Class Database
         mMdb(1) = New DatabaseOperateJet
 
         ' Each operator object is told its slot: 0 for main, 1 for sub.
-        mSql.Index = 0
-        mMdb(0).Index = 0
-        mMdb(1).Index = 1
+        mSql.Index = DB_MAIN
+        mMdb(0).Index = DB_MAIN
+        mMdb(1).Index = DB_SUB
 
     End Sub
 
@@ -169,14 +169,10 @@ Public Class Database
     ''' </summary>
     Public ReadOnly Property CanChangeToSubServer() As Boolean
         Get
-            Dim result As Boolean = False
-
-            result = _
+            Return _
               (Kind = DatabaseKind.SqlServer) AndAlso _
               (MainSub = DB_MAIN) AndAlso _
               GetSettingUseSubServer()
-
-            Return result
         End Get
     End Property
 
@@ -510,29 +506,29 @@ Public Class Database
         Select Case enmKind
             Case DatabaseKind.SqlServer
                 If mSql.Connetion IsNot Nothing Then
-                    ' ConnectionState.Closed is 0, so any other state counts as opened. That
-                    ' includes Connecting, Executing, Fetching and Broken.
-                    bolResult = mSql.Connetion.State > 0
+                    ' Any state other than Closed counts as opened. That includes Connecting,
+                    ' Executing, Fetching and Broken.
+                    bolResult = mSql.Connetion.State > ConnectionState.Closed
                 End If
             Case DatabaseKind.MdbJet
                 If mMdb(0).Connetion IsNot Nothing Then
-                    bolResult = mMdb(0).Connetion.State > 0
+                    bolResult = mMdb(0).Connetion.State > ConnectionState.Closed
                 End If
             Case DatabaseKind.MdbJetDouble
                 Select Case OperateState
                     Case DatabaseOperateState.Normal
                         If (mMdb(0).Connetion IsNot Nothing) And _
                            (mMdb(1).Connetion IsNot Nothing) Then
-                            bolResult = (mMdb(0).Connetion.State > 0) And _
-                                        (mMdb(1).Connetion.State > 0)
+                            bolResult = (mMdb(0).Connetion.State > ConnectionState.Closed) And _
+                                        (mMdb(1).Connetion.State > ConnectionState.Closed)
                         End If
                     Case DatabaseOperateState.AliveMain
                         If mMdb(0).Connetion IsNot Nothing Then
-                            bolResult = (mMdb(0).Connetion.State > 0)
+                            bolResult = (mMdb(0).Connetion.State > ConnectionState.Closed)
                         End If
                     Case DatabaseOperateState.AliveSub
                         If mMdb(1).Connetion IsNot Nothing Then
-                            bolResult = (mMdb(1).Connetion.State > 0)
+                            bolResult = (mMdb(1).Connetion.State > ConnectionState.Closed)
                         End If
                 End Select
         End Select
@@ -542,7 +538,7 @@ Public Class Database
     End Function
 
     ''' <summary>トランザクションオブジェクト生成メソッド</summary>
-    ''' <param name="enmLevel">IsolationLEvelEnum</param>
+    ''' <param name="enmLevel">IsolationLevel</param>
     ''' <returns>トランザクションオブジェクトの配列</returns>
     Public Function GetDataTransaction( _
          ByRef enmLevel As IsolationLevel) As DbTransaction()
@@ -551,37 +547,37 @@ Public Class Database
 
     ''' <summary>トランザクションオブジェクト生成メソッド</summary>
     ''' <param name="enmKind">データベース種別</param>
-    ''' <param name="enmLevel">IsolationLEvelEnum</param>
+    ''' <param name="enmLevel">IsolationLevel</param>
     ''' <returns>トランザクションオブジェクトの配列</returns>
     Public Function GetDataTransaction( _
          ByRef enmKind As DatabaseKind, _
          ByRef enmLevel As IsolationLevel) As DbTransaction()
         Dim ret() As DbTransaction = Nothing
 
-        ' The isolation level is fixed by the kind. SQL Server uses Serializable and Jet uses
-        ' ReadCommitted, the same values as SQL_ISOLATIONLEVEL and JET_ISOLATIONLEVEL.
+        ' The isolation level is fixed by the kind, whatever enmLevel says: SQL_ISOLATIONLEVEL
+        ' (Serializable) for SQL Server and JET_ISOLATIONLEVEL (ReadCommitted) for Jet.
         Select Case enmKind
             Case DatabaseKind.SqlServer
                 ReDim ret(0)
-                ret(0) = mSql.GetDataTransaction(IsolationLevel.Serializable)
+                ret(0) = mSql.GetDataTransaction(SQL_ISOLATIONLEVEL)
             Case DatabaseKind.MdbJet
                 ReDim ret(0)
-                ret(0) = mMdb(0).GetDataTransaction(IsolationLevel.ReadCommitted)
+                ret(0) = mMdb(0).GetDataTransaction(JET_ISOLATIONLEVEL)
             Case DatabaseKind.MdbJetDouble
                 Select Case mOperateState
                     Case DatabaseOperateState.AliveMain
                         ReDim ret(0)
-                        ret(0) = mMdb(0).GetDataTransaction(IsolationLevel.ReadCommitted)
+                        ret(0) = mMdb(0).GetDataTransaction(JET_ISOLATIONLEVEL)
                     Case DatabaseOperateState.AliveSub
                         ReDim ret(0)
-                        ret(0) = mMdb(1).GetDataTransaction(IsolationLevel.ReadCommitted)
+                        ret(0) = mMdb(1).GetDataTransaction(JET_ISOLATIONLEVEL)
                     ' When neither single-file state applies, both files get a transaction.
                     ' Element 0 belongs to the main file and element 1 to the sub file, and
                     ' callers must commit or roll back every element.
                     Case Else
                         ReDim ret(1)
-                        ret(0) = mMdb(0).GetDataTransaction(IsolationLevel.ReadCommitted)
-                        ret(1) = mMdb(1).GetDataTransaction(IsolationLevel.ReadCommitted)
+                        ret(0) = mMdb(0).GetDataTransaction(JET_ISOLATIONLEVEL)
+                        ret(1) = mMdb(1).GetDataTransaction(JET_ISOLATIONLEVEL)
                 End Select
         End Select
 
@@ -1256,7 +1252,7 @@ Public Class Database
         Dim strSql As String = "SELECT COUNT(*) FROM " & strTable
         Dim bolResult As Boolean = False
         Try
-            Dim datTable As DataTable = GetDataTable(strSql)
+            GetDataTable(strSql)
             bolResult = True
         Catch ex As Exception
         End Try
@@ -1406,10 +1402,10 @@ Public Class Database
         Dim key As String = KEY_CONNECT_JET
         ' Index 1 writes ConnectMdbSub and index 2 writes ConnectSubserverMdb. Every other
         ' index writes ConnectMdb.
-        If intIndex = 1 Then
+        If intIndex = DB_SUB Then
             key = key + KEY_CONNECT_ADD_SUB
         End If
-        If intIndex = 2 Then
+        If intIndex = DB_MDB_SUBSERVER Then
             key = KEY_CONNECT_SUBSERVER_JET
         End If
         ' Removing the entry first turns the Add into a replace of any entry with the same
@@ -1417,7 +1413,7 @@ Public Class Database
         appConfig.ConnectionStrings.ConnectionStrings.Remove(key)
         Dim conStrSettings As New ConnectionStringSettings
         conStrSettings.Name = key
-        conStrSettings.ProviderName = "System.Data.OleDbClient"
+        conStrSettings.ProviderName = "System.Data.OleDb"
         conStrSettings.ConnectionString = con.ConnectionString
         appConfig.ConnectionStrings.ConnectionStrings.Add(conStrSettings)
         ' Only modified sections are written. RefreshSection makes the next
@@ -1496,9 +1492,7 @@ Public Class Database
             appConfig = ConfigurationManager.OpenExeConfiguration( _
                           ConfigurationUserLevel.None)
         Catch ex As Exception
-            Dim strMsg As String
-            strMsg = ex.Message
-            Throw New ExceptionCommon(strMsg, ex)
+            Throw New ExceptionCommon(ex.Message, ex)
         End Try
         appConfig.AppSettings.Settings.Remove(KEY_DB_KIND)
         appConfig.AppSettings.Settings.Add(KEY_DB_KIND, strKind)
@@ -1608,12 +1602,12 @@ Public Class Database
         ' Key mapping: index 0 uses ConnectMdb, 1 uses ConnectMdbSub, 2 uses
         ' ConnectSubserverMdb. Any other index falls back to ConnectMdb.
         Dim key As String = KEY_CONNECT_JET
-        If intIndex = 1 Then
+        If intIndex = DB_SUB Then
             key = key + KEY_CONNECT_ADD_SUB
         End If
         ' In sub-server MDB mode, index 0 is read from the sub-server key unless pSetting is
         ' True. Pass pSetting True to read or edit the stored main MDB entry itself.
-        If intIndex = 2 OrElse (Not pSetting AndAlso mIsSubServerMDB AndAlso intIndex = 0) Then
+        If intIndex = DB_MDB_SUBSERVER OrElse (Not pSetting AndAlso mIsSubServerMDB AndAlso intIndex = DB_MAIN) Then
             key = KEY_CONNECT_SUBSERVER_JET
         End If
         Dim setting As ConnectionStringSettings
@@ -1621,7 +1615,7 @@ Public Class Database
         If setting IsNot Nothing Then
             ' A non-empty MainMdbHddPath replaces the file path for index 0 and 2, but only
             ' when pSetting is False. Index 1 always keeps the path stored in the config.
-            If MainMdbHddPath <> "" AndAlso intIndex <> 1 AndAlso Not pSetting Then
+            If MainMdbHddPath <> "" AndAlso intIndex <> DB_SUB AndAlso Not pSetting Then
                 Dim Builder As New OleDbConnectionStringBuilder(setting.ConnectionString)
                 Builder.DataSource = MainMdbHddPath
                 Return Builder
@@ -1929,7 +1923,6 @@ Public Class Database
         Dim p As System.Net.NetworkInformation.Ping = _
             New System.Net.NetworkInformation.Ping
         Dim reply As System.Net.NetworkInformation.PingReply = Nothing
-        Dim stream As String = ""
         Try
             ' Wait at most 3000 ms for a reply. An exception, for example when the host name
             ' cannot be resolved, is returned through pEx and counts as unreachable. Callers

@@ -90,7 +90,7 @@ Friend Class DatabaseOperateJet
     End Property
 
     '***************************************************************************
-    'DatabaseOperateManagerから呼ばれる、内部関数
+    'Databaseから呼ばれる、内部関数
     '***************************************************************************
     '***************************************************************************
     '内容 : DBとの接続を閉じる。
@@ -125,12 +125,12 @@ Friend Class DatabaseOperateJet
     Friend Function ConcatDatabaseName(ByRef strTableName As String) As String Implements IDatabaseOperate.ConcatDatabaseName
         Dim strResult As String = strTableName
         If (mConnectionString IsNot Nothing) AndAlso (Not String.IsNullOrEmpty(mConnectionString.DataSource)) Then
-            Dim strIndex As String = mConnectionString.DataSource
+            Dim strDataSource As String = mConnectionString.DataSource
             Dim strPassword As String = GetPassword(mConnectionString)
             If String.IsNullOrEmpty(strPassword) Then
-                strResult = "[" & strIndex & "]" & "." & strResult
+                strResult = "[" & strDataSource & "]" & "." & strResult
             Else
-                strResult = "[" & strIndex & ";" & "PWD=" & strPassword & "]" & "." & strResult
+                strResult = "[" & strDataSource & ";" & "PWD=" & strPassword & "]" & "." & strResult
             End If
         End If
         Return strResult
@@ -191,7 +191,7 @@ Friend Class DatabaseOperateJet
     Friend Function GetDataAdapter(ByRef strSql As String) As DbDataAdapter
         Dim cmdCommand As OleDbCommand = CType(GetDataCommand(strSql), OleDbCommand)
         ' The adapter keeps the command as its SelectCommand, so it is not disposed here.
-        GetDataAdapter = CType(GetDataAdapter(cmdCommand), OleDbDataAdapter)
+        GetDataAdapter = GetDataAdapter(cmdCommand)
         cmdCommand = Nothing
     End Function
     Friend Function GetDataAdapter(ByVal cmdCommand As DbCommand) As DbDataAdapter Implements IDatabaseOperate.GetDataAdapter
@@ -278,11 +278,12 @@ Friend Class DatabaseOperateJet
                         OrElse nativeError = NATIVE_ERR_MDBUNKNOWN OrElse nativeError = NATIVE_ERR_ACCDBACTIVE _
                         OrElse nativeError = NATIVE_ERR_ACCDBSERCH OrElse nativeError = NATIVE_ERR_ACCDBADMIN Then
 
-                        ' At most three retries, 500 ms apart. That is four attempts and about
-                        ' 1.5 seconds of waiting before the driver message is reported.
-                        If i < 3 Then
+                        ' At most UPDATE_RETRY_COUNT (3) retries, UPDATE_RETRY_SLEEP (500) ms apart.
+                        ' That is four attempts and about 1.5 seconds of waiting before the driver
+                        ' message is reported.
+                        If i < Database.UPDATE_RETRY_COUNT Then
 
-                            Thread.Sleep(500)
+                            Thread.Sleep(Database.UPDATE_RETRY_SLEEP)
 
                             objAdapter.Dispose()
                             objResult.Dispose()

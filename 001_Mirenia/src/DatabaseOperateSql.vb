@@ -49,7 +49,7 @@ Friend Class DatabaseOperateSql
     End Property
 
     '***************************************************************************
-    'DatabaseOperateManagerから呼ばれる、内部関数
+    'Databaseから呼ばれる、内部関数
     '***************************************************************************
     '***************************************************************************
     '内容 : DBとの接続を閉じる。
@@ -84,14 +84,14 @@ Friend Class DatabaseOperateSql
     Friend Function ConcatDatabaseName(ByRef strTableName As String) As String Implements IDatabaseOperate.ConcatDatabaseName
         Dim strResult As String = strTableName
         If (mConnectionString IsNot Nothing) AndAlso (Not String.IsNullOrEmpty(mConnectionString.DataSource)) Then
-            Dim strIndex As String = mConnectionString.DataSource
+            Dim strServer As String = mConnectionString.DataSource
             Dim strCatalog As String = mConnectionString.InitialCatalog
             Dim strUid As String = mConnectionString.UserID
             Dim strPwd As String = mConnectionString.Password
 
             Dim strConnection As String = "ODBC;DRIVER=SQL Server;"
-            If Not String.IsNullOrEmpty(strIndex) Then
-                strConnection = strConnection & "SERVER=" & strIndex & ";"
+            If Not String.IsNullOrEmpty(strServer) Then
+                strConnection = strConnection & "SERVER=" & strServer & ";"
             End If
             If Not String.IsNullOrEmpty(strCatalog) Then
                 strConnection = strConnection & "DATABASE=" & strCatalog & ";"
@@ -166,7 +166,7 @@ Friend Class DatabaseOperateSql
     '***************************************************************************
     Friend Function GetDataAdapter(ByRef strSql As String) As DbDataAdapter
         Dim cmdCommand As SqlCommand = CType(GetDataCommand(strSql), SqlCommand)
-        GetDataAdapter = CType(GetDataAdapter(cmdCommand), SqlDataAdapter)
+        GetDataAdapter = GetDataAdapter(cmdCommand)
         cmdCommand.Dispose()
         cmdCommand = Nothing
     End Function
