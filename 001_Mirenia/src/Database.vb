@@ -428,23 +428,23 @@ Public Class Database
     Public Function GetConnection(ByRef enmKind As DatabaseKind, ByRef intIndex As Integer) As DbConnection
         Select Case enmKind
             Case DatabaseKind.SqlServer
-                Return mSql.Connetion
+                Return mSql.Connection
             Case DatabaseKind.MdbJet
-                Return mMdb(0).Connetion
+                Return mMdb(0).Connection
             Case DatabaseKind.MdbJetDouble
                 ' Asking for a dead slot returns the other slot's connection. Indexes other
                 ' than 0 and 1 fall through to Nothing.
                 Select Case intIndex
                     Case 0
                         If (mOperateState And DatabaseOperateState.AliveMain) = DatabaseOperateState.AliveMain Then
-                            Return mMdb(intIndex).Connetion
+                            Return mMdb(intIndex).Connection
                         End If
-                        Return mMdb(1).Connetion
+                        Return mMdb(1).Connection
                     Case 1
                         If (mOperateState And DatabaseOperateState.AliveSub) = DatabaseOperateState.AliveSub Then
-                            Return mMdb(intIndex).Connetion
+                            Return mMdb(intIndex).Connection
                         End If
-                        Return mMdb(0).Connetion
+                        Return mMdb(0).Connection
                 End Select
         End Select
         ' Nothing is returned for None or for an index outside 0 and 1. Callers must check
@@ -470,20 +470,20 @@ Public Class Database
 
         Select Case enmKind
             Case DatabaseKind.SqlServer
-                bolResult = mSql.Connetion IsNot Nothing
+                bolResult = mSql.Connection IsNot Nothing
             Case DatabaseKind.MdbJet
-                bolResult = mMdb(0).Connetion IsNot Nothing
+                bolResult = mMdb(0).Connection IsNot Nothing
             Case DatabaseKind.MdbJetDouble
                 ' States are matched exactly. Normal requires both files to have connections,
                 ' and any other combined state gives False.
                 Select Case OperateState
                     Case DatabaseOperateState.Normal
-                        bolResult = (mMdb(0).Connetion IsNot Nothing) And _
-                                     (mMdb(1).Connetion IsNot Nothing)
+                        bolResult = (mMdb(0).Connection IsNot Nothing) And _
+                                     (mMdb(1).Connection IsNot Nothing)
                     Case DatabaseOperateState.AliveMain
-                        bolResult = (mMdb(0).Connetion IsNot Nothing)
+                        bolResult = (mMdb(0).Connection IsNot Nothing)
                     Case DatabaseOperateState.AliveSub
-                        bolResult = (mMdb(1).Connetion IsNot Nothing)
+                        bolResult = (mMdb(1).Connection IsNot Nothing)
                 End Select
         End Select
 
@@ -505,30 +505,30 @@ Public Class Database
 
         Select Case enmKind
             Case DatabaseKind.SqlServer
-                If mSql.Connetion IsNot Nothing Then
+                If mSql.Connection IsNot Nothing Then
                     ' Any state other than Closed counts as opened. That includes Connecting,
                     ' Executing, Fetching and Broken.
-                    bolResult = mSql.Connetion.State > ConnectionState.Closed
+                    bolResult = mSql.Connection.State > ConnectionState.Closed
                 End If
             Case DatabaseKind.MdbJet
-                If mMdb(0).Connetion IsNot Nothing Then
-                    bolResult = mMdb(0).Connetion.State > ConnectionState.Closed
+                If mMdb(0).Connection IsNot Nothing Then
+                    bolResult = mMdb(0).Connection.State > ConnectionState.Closed
                 End If
             Case DatabaseKind.MdbJetDouble
                 Select Case OperateState
                     Case DatabaseOperateState.Normal
-                        If (mMdb(0).Connetion IsNot Nothing) And _
-                           (mMdb(1).Connetion IsNot Nothing) Then
-                            bolResult = (mMdb(0).Connetion.State > ConnectionState.Closed) And _
-                                        (mMdb(1).Connetion.State > ConnectionState.Closed)
+                        If (mMdb(0).Connection IsNot Nothing) And _
+                           (mMdb(1).Connection IsNot Nothing) Then
+                            bolResult = (mMdb(0).Connection.State > ConnectionState.Closed) And _
+                                        (mMdb(1).Connection.State > ConnectionState.Closed)
                         End If
                     Case DatabaseOperateState.AliveMain
-                        If mMdb(0).Connetion IsNot Nothing Then
-                            bolResult = (mMdb(0).Connetion.State > ConnectionState.Closed)
+                        If mMdb(0).Connection IsNot Nothing Then
+                            bolResult = (mMdb(0).Connection.State > ConnectionState.Closed)
                         End If
                     Case DatabaseOperateState.AliveSub
-                        If mMdb(1).Connetion IsNot Nothing Then
-                            bolResult = (mMdb(1).Connetion.State > ConnectionState.Closed)
+                        If mMdb(1).Connection IsNot Nothing Then
+                            bolResult = (mMdb(1).Connection.State > ConnectionState.Closed)
                         End If
                 End Select
         End Select
@@ -602,26 +602,26 @@ Public Class Database
         Select Case enmKind
             Case DatabaseKind.SqlServer
                 ReDim ret(0)
-                ' The connection must already exist through CreatConnection. If Connetion is
+                ' The connection must already exist through CreatConnection. If Connection is
                 ' Nothing, this line throws.
-                ret(0) = mSql.Connetion.CreateCommand
+                ret(0) = mSql.Connection.CreateCommand
             Case DatabaseKind.MdbJet
                 ReDim ret(0)
-                ret(0) = mMdb(0).Connetion.CreateCommand
+                ret(0) = mMdb(0).Connection.CreateCommand
             Case DatabaseKind.MdbJetDouble
                 Select Case mOperateState
                     Case DatabaseOperateState.AliveMain
                         ReDim ret(0)
-                        ret(0) = mMdb(0).Connetion.CreateCommand
+                        ret(0) = mMdb(0).Connection.CreateCommand
 
                     Case DatabaseOperateState.AliveSub
                         ReDim ret(0)
-                        ret(0) = mMdb(1).Connetion.CreateCommand
+                        ret(0) = mMdb(1).Connection.CreateCommand
 
                     Case Else
                         ReDim ret(1)
-                        ret(0) = mMdb(0).Connetion.CreateCommand
-                        ret(1) = mMdb(1).Connetion.CreateCommand
+                        ret(0) = mMdb(0).Connection.CreateCommand
+                        ret(1) = mMdb(1).Connection.CreateCommand
                 End Select
         End Select
 
@@ -1769,16 +1769,16 @@ Public Class Database
         Dim cnnTmp As DbConnection = Nothing
         Select Case enmKind
             Case DatabaseKind.SqlServer
-                cnnTmp = mSql.Connetion
+                cnnTmp = mSql.Connection
             Case DatabaseKind.MdbJet
-                cnnTmp = mMdb(0).Connetion
+                cnnTmp = mMdb(0).Connection
             Case DatabaseKind.MdbJetDouble
                 ' The schema is read from one file only: the main MDB when it is alive,
                 ' otherwise the sub MDB.
                 If (mOperateState And DatabaseOperateState.AliveMain) = DatabaseOperateState.AliveMain Then
-                    cnnTmp = mMdb(0).Connetion
+                    cnnTmp = mMdb(0).Connection
                 Else
-                    cnnTmp = mMdb(1).Connetion
+                    cnnTmp = mMdb(1).Connection
                 End If
 
         End Select

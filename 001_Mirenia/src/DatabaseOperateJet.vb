@@ -14,13 +14,13 @@ Friend Class DatabaseOperateJet
     'コンストラクタ
     '***************************************************************************
     Friend Sub New()
-        Connetion = Nothing
+        Connection = Nothing
         mConnectionString = Nothing
     End Sub
     '***************************************************************************
     '変数定義
     '***************************************************************************
-    Friend Connetion As OleDbConnection = Nothing
+    Friend Connection As OleDbConnection = Nothing
     Private mConnectionString As OleDbConnectionStringBuilder = Nothing
     Private mIndex As Integer = 0
 
@@ -94,23 +94,23 @@ Friend Class DatabaseOperateJet
     '***************************************************************************
     '***************************************************************************
     '内容 : DBとの接続を閉じる。
-    '引数 : Connetion - 接続先
+    '引数 : Connection - 接続先
     '戻値 : OK  - 無事に閉じることに成功
     '       Others - 失敗
     '***************************************************************************
     Friend Sub CloseConnection(Optional ByVal isMdb As Boolean = False) Implements IDatabaseOperate.CloseConnection
         ' The Jet connection is closed only when isMdb is True. With the default False this
         ' call does nothing.
-        If (Not isMdb Or Connetion Is Nothing) Then
+        If (Not isMdb Or Connection Is Nothing) Then
             Return
         End If
 
-        If (Connetion.State = ConnectionState.Closed) Then
+        If (Connection.State = ConnectionState.Closed) Then
             Return
         End If
 
         Try
-            Connetion.Close()
+            Connection.Close()
         Catch ex As Exception
             Dim strDetail As String = ex.Message & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, ex, mIndex)
@@ -147,29 +147,29 @@ Friend Class DatabaseOperateJet
         ' cast below needs an OleDbConnectionStringBuilder; any other builder type fails with
         ' InvalidCastException after the new connection has already been assigned.
         DestroyConnection()
-        Connetion = New OleDbConnection(bldBuilder.ConnectionString)
+        Connection = New OleDbConnection(bldBuilder.ConnectionString)
         mConnectionString = CType(bldBuilder, OleDbConnectionStringBuilder)
     End Sub
 
     '***************************************************************************
     '内容 : DBとの接続解除
-    '引数 : Connetion - 解除する
+    '引数 : Connection - 解除する
     '戻値 : OK  - 無事に解除することに成功
     '       Others - 失敗
     '***************************************************************************
     Friend Sub DestroyConnection() Implements IDatabaseOperate.DestroyConnection
-        If (Connetion IsNot Nothing) Then
+        If (Connection IsNot Nothing) Then
             Try
-                If Not Connetion.State = ConnectionState.Closed Then
-                    Connetion.Close()
+                If Not Connection.State = ConnectionState.Closed Then
+                    Connection.Close()
                     ' The pool is released only when the connection was not already closed.
                     OleDbConnection.ReleaseObjectPool()
                 End If
             Finally
                 ' Dispose and clearing the field run even if Close throws, so the object
                 ' always ends up without a connection.
-                Connetion.Dispose()
-                Connetion = Nothing
+                Connection.Dispose()
+                Connection = Nothing
             End Try
         End If
     End Sub
@@ -195,7 +195,7 @@ Friend Class DatabaseOperateJet
         cmdCommand = Nothing
     End Function
     Friend Function GetDataAdapter(ByVal cmdCommand As DbCommand) As DbDataAdapter Implements IDatabaseOperate.GetDataAdapter
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
@@ -225,11 +225,11 @@ Friend Class DatabaseOperateJet
     '戻値 : データコマンド
     '***************************************************************************
     Friend Function GetDataCommand(ByRef strSql As String) As DbCommand Implements IDatabaseOperate.GetDataCommand
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
-        Dim objResult As OleDbCommand = Connetion.CreateCommand()
+        Dim objResult As OleDbCommand = Connection.CreateCommand()
         objResult.CommandText = strSql
         Return objResult
     End Function
@@ -251,7 +251,7 @@ Friend Class DatabaseOperateJet
     ''' adapter is always disposed before any exception is thrown.
     ''' </summary>
     Friend Function GetDataTable(ByVal cmdCommand As DbCommand) As DataTable Implements IDatabaseOperate.GetDataTable
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。"
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
@@ -356,7 +356,7 @@ Friend Class DatabaseOperateJet
     '戻値 : データトランザクション
     '***************************************************************************
     Friend Function GetDataTransaction(ByVal enmLevel As IsolationLevel) As DbTransaction Implements IDatabaseOperate.GetDataTransaction
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
@@ -364,10 +364,10 @@ Friend Class DatabaseOperateJet
         ' calling OpenConnection first.
         Do
             'Connectionステータスチェック
-            If Connetion.State = ConnectionState.Open Then
+            If Connection.State = ConnectionState.Open Then
                 Exit Do
-            ElseIf Connetion.State = ConnectionState.Closed Then
-                Connetion.Open()
+            ElseIf Connection.State = ConnectionState.Closed Then
+                Connection.Open()
 
                 'ConnectionedからOpen()したが解決せぬ場合
             Else
@@ -380,7 +380,7 @@ Friend Class DatabaseOperateJet
 
             ' A failure from BeginTransaction becomes ExceptionDbUpdate carrying the driver
             ' message.
-            objResult = Connetion.BeginTransaction(enmLevel)
+            objResult = Connection.BeginTransaction(enmLevel)
 
         Catch ex As Exception
             Dim strDetail As String = ex.Message
@@ -398,7 +398,7 @@ Friend Class DatabaseOperateJet
 
     '***************************************************************************
     '内容 : DBとの接続を開く。
-    '引数 : Connetion - 接続先
+    '引数 : Connection - 接続先
     '戻値 : OK  - 無事に開くことに成功
     '       Others - 失敗
     '***************************************************************************
@@ -408,21 +408,21 @@ Friend Class DatabaseOperateJet
             Return
         End If
 
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "有効な接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
 
-        If Connetion.State = ConnectionState.Open Then
+        If Connection.State = ConnectionState.Open Then
             Return
         End If
         Try
             ' A connection in any state other than Open or Closed is closed first, so Open
             ' always starts from Closed.
-            If Not Connetion.State = ConnectionState.Closed Then
-                Connetion.Close()
+            If Not Connection.State = ConnectionState.Closed Then
+                Connection.Close()
             End If
-            Connetion.Open()
+            Connection.Open()
         Catch ex As Exception
             ' Every open failure is reported as the register-not-found message. The driver
             ' exception is not attached as the inner exception.

@@ -12,12 +12,12 @@ Friend Class DatabaseOperateSql
     'コンストラクタ
     '***************************************************************************
     Friend Sub New()
-        Connetion = Nothing
+        Connection = Nothing
     End Sub
     '***************************************************************************
     '変数定義
     '***************************************************************************
-    Friend Connetion As SqlConnection = Nothing
+    Friend Connection As SqlConnection = Nothing
     Private mConnectionString As SqlConnectionStringBuilder = Nothing
     Private mIndex As Integer = 0
 
@@ -53,22 +53,22 @@ Friend Class DatabaseOperateSql
     '***************************************************************************
     '***************************************************************************
     '内容 : DBとの接続を閉じる。
-    '引数 : Connetion - 接続先
+    '引数 : Connection - 接続先
     '戻値 : OK  - 無事に閉じることに成功
     '       Others - 失敗
     '***************************************************************************
     Friend Sub CloseConnection(Optional ByVal isMdb As Boolean = False) Implements IDatabaseOperate.CloseConnection
         ' isMdb has no effect here; any connection that is not already closed gets closed.
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Return
         End If
 
-        If (Connetion.State = ConnectionState.Closed) Then
+        If (Connection.State = ConnectionState.Closed) Then
             Return
         End If
 
         Try
-            Connetion.Close()
+            Connection.Close()
         Catch ex As Exception
             Dim strDetail As String = ex.Message & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, ex, mIndex)
@@ -124,29 +124,29 @@ Friend Class DatabaseOperateSql
         ' The old connection is destroyed before the new one is stored. The cast below needs a
         ' SqlConnectionStringBuilder.
         DestroyConnection()
-        Connetion = New SqlConnection(bldBuilder.ConnectionString)
+        Connection = New SqlConnection(bldBuilder.ConnectionString)
         mConnectionString = CType(bldBuilder, SqlConnectionStringBuilder)
     End Sub
 
     '***************************************************************************
     '内容 : DBとの接続解除
-    '引数 : Connetion - 解除する
+    '引数 : Connection - 解除する
     '戻値 : OK  - 無事に解除することに成功
     '       Others - 失敗
     '***************************************************************************
     Friend Sub DestroyConnection() Implements IDatabaseOperate.DestroyConnection
-        If (Connetion IsNot Nothing) Then
+        If (Connection IsNot Nothing) Then
             Try
-                If Not Connetion.State = ConnectionState.Closed Then
-                    Connetion.Close()
+                If Not Connection.State = ConnectionState.Closed Then
+                    Connection.Close()
                 End If
             Finally
                 ' ClearPool runs even if Close throws. It discards pooled connections for this
                 ' connection string, so the next Open makes a new physical connection.
-                SqlConnection.ClearPool(Connetion)
-                Connetion.Dispose()
+                SqlConnection.ClearPool(Connection)
+                Connection.Dispose()
             End Try
-            Connetion = Nothing
+            Connection = Nothing
         End If
     End Sub
 
@@ -171,7 +171,7 @@ Friend Class DatabaseOperateSql
         cmdCommand = Nothing
     End Function
     Friend Function GetDataAdapter(ByVal cmdCommand As DbCommand) As DbDataAdapter Implements IDatabaseOperate.GetDataAdapter
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
@@ -201,11 +201,11 @@ Friend Class DatabaseOperateSql
     '戻値 : データコマンド
     '***************************************************************************
     Friend Function GetDataCommand(ByRef strSql As String) As DbCommand Implements IDatabaseOperate.GetDataCommand
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
-        Dim objResult As SqlCommand = Connetion.CreateCommand()
+        Dim objResult As SqlCommand = Connection.CreateCommand()
         objResult.CommandText = strSql
         Return objResult
     End Function
@@ -226,7 +226,7 @@ Friend Class DatabaseOperateSql
     ''' the footer and is thrown after the adapter is disposed.
     ''' </summary>
     Friend Function GetDataTable(ByVal cmdCommand As DbCommand) As DataTable Implements IDatabaseOperate.GetDataTable
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
@@ -262,7 +262,7 @@ Friend Class DatabaseOperateSql
     '戻値 : データトランザクション
     '***************************************************************************
     Friend Function GetDataTransaction(ByVal enmLevel As IsolationLevel) As DbTransaction Implements IDatabaseOperate.GetDataTransaction
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
@@ -271,7 +271,7 @@ Friend Class DatabaseOperateSql
         Try
             ' The connection is not opened here. It must already be open, or BeginTransaction
             ' fails and the failure is reported as ExceptionDbUpdate.
-            objResult = Connetion.BeginTransaction(enmLevel)
+            objResult = Connection.BeginTransaction(enmLevel)
         Catch ex As Exception
             Dim strDetail As String = ex.Message & ERROR_FOOTER
             exReturn = New ExceptionDbUpdate(strDetail, ex, mIndex)
@@ -288,26 +288,26 @@ Friend Class DatabaseOperateSql
 
     '***************************************************************************
     '内容 : DBとの接続を開く。
-    '引数 : Connetion - 接続先
+    '引数 : Connection - 接続先
     '戻値 : OK  - 無事に開くことに成功
     '       Others - 失敗
     '***************************************************************************
     Friend Sub OpenConnection(Optional ByVal isMdb As Boolean = False) Implements IDatabaseOperate.OpenConnection
-        If Connetion Is Nothing Then
+        If Connection Is Nothing Then
             Dim strDetail As String = "有効な接続が作成されていません。" & ERROR_FOOTER
             Throw New ExceptionDbConnect(strDetail, mIndex)
         End If
 
-        If Connetion.State = ConnectionState.Open Then
+        If Connection.State = ConnectionState.Open Then
             Return
         End If
 
         Try
             ' A connection in any state other than Open or Closed is closed before Open.
-            If Not Connetion.State = ConnectionState.Closed Then
-                Connetion.Close()
+            If Not Connection.State = ConnectionState.Closed Then
+                Connection.Close()
             End If
-            Connetion.Open()
+            Connection.Open()
         Catch ex As Exception
             ' Unlike the Jet class, the driver message and the driver exception are both kept.
             Dim strDetail As String = ex.Message & ERROR_FOOTER
