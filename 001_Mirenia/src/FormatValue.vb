@@ -88,7 +88,7 @@ Partial Public Class FormatValue
 
             ' The stored start is yyyyMMdd, e.g. 19890108 becomes "1989/01/08" before parsing.
             Dim datBasis As Date = ParseDate(IntDateSprit(prev(1)))
-            Dim intPrevYears As Integer = prev(0)
+            Dim intPrevEra As Integer = prev(0)
             Dim datMax As Date = FormatJP.Calendar.MaxSupportedDateTime.Date
 
             ' Walks forward one day at a time from the start of the last listed era until GetEra
@@ -98,7 +98,7 @@ Partial Public Class FormatValue
 
                 Dim intEra As Integer = FormatJP.Calendar.GetEra(datBasis)
 
-                If intEra <> intPrevYears Then
+                If intEra <> intPrevEra Then
                     Dim strName As String = FormatJP.GetAbbreviatedEraName(intEra)
 
                     ' Looks for a single letter A to Z that FormatJP.GetEra maps back to this era.
@@ -121,7 +121,7 @@ Partial Public Class FormatValue
                     ' is appended.
                     If FormatDataJPI.Count <= FormatJP.Calendar.Eras.Length Then Exit Do
 
-                    intPrevYears = intEra
+                    intPrevEra = intEra
                 End If
             Loop
         End If
@@ -347,7 +347,7 @@ Partial Public Class FormatValue
     ''' <param name="datValue"></param>
     ''' <param name="useFirstYearText"></param>
     ''' <returns></returns>
-    Private Function convartJPText(ByRef strValue As String _
+    Private Function convertJPText(ByRef strValue As String _
                                     , ByRef datValue As Date _
                                     , ByRef useFirstYearText As Boolean) As String
         ' 元年 is written only when requested and when the text contains "1年".
@@ -367,31 +367,31 @@ Partial Public Class FormatValue
             If FormatJP.Calendar.GetYear(datValue) = 1 Then
                 ' "gy" yields the era name followed by the year 1; removing that digit below
                 ' leaves the era name as the regex prefix.
-                Dim strToday As String = datValue.ToString("gy", FormatJP)
+                Dim strEraName As String = datValue.ToString("gy", FormatJP)
                 ' When IsEra2019Date matches, the era name from stZenkaiEra is used instead of the
                 ' calendar's.
                 If (culJP.IsEra2019Date(datValue, stZenkaiEra)) Then
-                    strToday = stZenkaiEra.Japanese & "1"
+                    strEraName = stZenkaiEra.Japanese & "1"
                 End If
                 ' When the text does not end in 1, no replacement is made.
-                If (strToday.LastIndexOf("1"c) <> strToday.Length - 1) Then
+                If (strEraName.LastIndexOf("1"c) <> strEraName.Length - 1) Then
                     Exit Try
                 End If
-                strToday = strToday.Substring(0, strToday.Length - 1)
+                strEraName = strEraName.Substring(0, strEraName.Length - 1)
                 ' The pattern matches the era name, optional whitespace, an optional leading 0 and
                 ' "1年", and keeps the whitespace. For example, "<era> 01年" becomes "<era> 元年".
-                regFrom = strToday & REPLACE_JP_FIRSTYEAR_REGEX_OLD
-                regTo = strToday & REPLACE_JP_FIRSTYEAR_REGEX_NEW
+                regFrom = strEraName & REPLACE_JP_FIRSTYEAR_REGEX_OLD
+                regTo = strEraName & REPLACE_JP_FIRSTYEAR_REGEX_NEW
             Else
                 ' Outside a calendar first year, the replacement still applies when IsEra2019Date
                 ' matches.
                 If culJP.IsEra2019Date(datValue, stZenkaiEra) Then
-                    Dim strToday As String = stZenkaiEra.Japanese & "1"
+                    Dim strEraName As String = stZenkaiEra.Japanese & "1"
                     ' Adding and then removing "1" leaves stZenkaiEra.Japanese itself as the
                     ' prefix.
-                    strToday = strToday.Substring(0, strToday.Length - 1)
-                    regFrom = strToday & REPLACE_JP_FIRSTYEAR_REGEX_OLD
-                    regTo = strToday & REPLACE_JP_FIRSTYEAR_REGEX_NEW
+                    strEraName = strEraName.Substring(0, strEraName.Length - 1)
+                    regFrom = strEraName & REPLACE_JP_FIRSTYEAR_REGEX_OLD
+                    regTo = strEraName & REPLACE_JP_FIRSTYEAR_REGEX_NEW
                 End If
             End If
         Catch ex As Exception
@@ -539,7 +539,6 @@ Partial Public Class FormatValue
     End Function
 
     Public Function IsEraNameAlphabetical(ByVal pChar As String) As Boolean
-        Dim enaRe As Boolean = False
         ' A multi-character argument counts as a match when it occurs anywhere in the string, e.g.
         ' "mM".
         If String.IsNullOrEmpty(pChar) OrElse eraNamesAlphabetical.IndexOf(pChar) < 0 Then
@@ -559,12 +558,11 @@ Partial Public Class FormatValue
     ''' <remarks></remarks>
     Public Function IntDateSprit(ByRef intDate As Integer) As String
         If (intDate < 0) Then Return String.Empty
-        Dim intYMD As Integer = CInt(intDate)
         ' Splits yyyyMMdd arithmetically, e.g. 19890108 gives 1989, 1 and 8, then "1989/01/08".
         ' The year is not padded, and negative input returns an empty string.
-        Dim intYear As Integer = intYMD \ 10000
-        Dim intMonth As Integer = (intYMD Mod 10000) \ 100
-        Dim intDay As Integer = intYMD Mod 100
+        Dim intYear As Integer = intDate \ 10000
+        Dim intMonth As Integer = (intDate Mod 10000) \ 100
+        Dim intDay As Integer = intDate Mod 100
 
         Return intYear.ToString() & FormatGG.DateSeparator & intMonth.ToString().PadLeft(2, "0"c) & FormatGG.DateSeparator & intDay.ToString().PadLeft(2, "0"c)
     End Function
@@ -619,7 +617,6 @@ Partial Public Class FormatValue
     Public Function ParseDate(ByRef strDate As String) As Date
         Dim resDate As Date
         Dim strGG As String _
-            , strJP As String _
             , exFirst As Exception = Nothing
 
         ' Gregorian en-US parsing is tried first, so text valid in both calendars is read as
@@ -635,7 +632,6 @@ Partial Public Class FormatValue
             'FormatGGの規定による変換に失敗した場合、和暦として変換できるか検証する
         End Try
 
-        strJP = strDate
         ' Gives the Japanese parse a numeric year, e.g. "平成元年1月8日" becomes "平成1年1月8日".
         strGG = strDate.Replace(REPLACE_JP_FIRSTYEAR_TEXT, REPLACE_JP_FIRSTYEAR_NUMBER)
 
@@ -684,10 +680,10 @@ Partial Public Class FormatValue
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function ParseLong(ByRef strNumber As String) As Long
-        Dim lontValue As Long = 0
+        Dim lngValue As Long = 0
         ' Same rules, over the Long range.
-        If Long.TryParse(strNumber, Globalization.NumberStyles.Integer, FormatGG, lontValue) Then
-            Return lontValue
+        If Long.TryParse(strNumber, Globalization.NumberStyles.Integer, FormatGG, lngValue) Then
+            Return lngValue
         End If
         Throw New ExceptionCommon("指定された値は整数値として使用できません。")
     End Function
@@ -742,7 +738,7 @@ Partial Public Class FormatValue
             Case GetType(Date)
                 Dim datValue As Date = DirectCast(objDate, Date)
                 Try
-                    Return convartJPText(culJP.ToJpEra2019(datValue, strFormat), datValue, useFirstYearText)
+                    Return convertJPText(culJP.ToJpEra2019(datValue, strFormat), datValue, useFirstYearText)
                 Catch ex As Exception
                     ' The fallback formats with FormatGG, so the g specifier gives Gregorian era
                     ' text, not Japanese.
@@ -754,7 +750,7 @@ Partial Public Class FormatValue
                 Dim strValue As String = DirectCast(objDate, String)
                 If TryParseDate(strValue, datValue) Then
                     Try
-                        Return convartJPText(culJP.ToJpEra2019(datValue, strFormat), datValue, useFirstYearText)
+                        Return convertJPText(culJP.ToJpEra2019(datValue, strFormat), datValue, useFirstYearText)
                     Catch ex As Exception
                         Return datValue.ToString(strFormat, FormatGG)
                     End Try
