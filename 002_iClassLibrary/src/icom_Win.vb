@@ -216,19 +216,19 @@ Public Class icom_Win
         ' space trims away, and there are entries for positions 1 to 9 only.
         Dim KanETA() As String = New String(9) {"　", "　", "十", "百", "千", "万", "十", "百", "千", "億"}
         Dim num() As String
-        Dim i, Len_Renamed As Short
+        Dim i, Keta As Short
         Dim wk As String
         KanNo = ""
         If No = Nothing Or No = "" Then Exit Function
 
-        Len_Renamed = No.Trim().Length
-        ReDim num(Len_Renamed)
+        Keta = No.Trim().Length
+        ReDim num(Keta)
         wk = No.Trim()
         ' num(1) holds the ones digit, num(2) the tens, and so on.
-        For i = 1 To Len_Renamed
-            num(i) = KanSuuji(Integer.Parse(wk.Substring(Len_Renamed - i, 1)))
+        For i = 1 To Keta
+            num(i) = KanSuuji(Integer.Parse(wk.Substring(Keta - i, 1)))
         Next
-        For i = 1 To Len_Renamed
+        For i = 1 To Keta
             ' "一" is dropped before 十, 百 and 千, but kept in the ones, 万 and 億 places, so 10 gives
             ' 十 and 10000 gives 一万.
             If i <> 1 And i <> 5 And i <> 9 And num(i) = "一" Then
@@ -237,7 +237,7 @@ Public Class icom_Win
 
             ' A zero is skipped together with its place unit, except when the input is the single
             ' digit "0".
-            If (i > 1 And num(i) = "零") Or (Len_Renamed <> 1 And num(i) = "零") Then
+            If (i > 1 And num(i) = "零") Or (Keta <> 1 And num(i) = "零") Then
             Else
                 KanNo = num(i) & KanETA(i).Trim() & KanNo
             End If
@@ -254,7 +254,6 @@ Public Class icom_Win
     Public Shared Function gAge(ByVal Kdate As String, ByVal Bdate As String) As Integer
         ' Returns the whole years between two dates in any Day_Conv input form. The result does
         ' not depend on the order of the arguments.
-        Dim bDdat As DateTime
         Dim iYear As Integer
         Dim Dd1 As DateTime
         Dim Day1, Day2 As DateTime
@@ -300,19 +299,16 @@ Public Class icom_Win
     '******************************************************************************
     Public Shared Function FD_Time(ByVal wk As String, ByVal cnv As String) As String
         Dim sTime As String
-        Dim wk3 As String
         Dim i As Short
 
         wk = wk.Trim()
         sTime = ""
-        wk3 = ""
 
         Select Case cnv
             Case "S"
                 ' Every ":" is removed from the long-time text of wk.
                 sTime = FormatDateTime(wk, DateFormat.LongTime)
                 Do
-                    i = 0
                     i = sTime.IndexOf(":")
                     If i = -1 Then Exit Do
                     sTime = iLeft(sTime, i) & sTime.Substring(i + 1)
@@ -331,8 +327,7 @@ Public Class icom_Win
                 If sTime.Length = 5 Then sTime = sTime & ":00"
                 If sTime.Length = 2 Then sTime = sTime & ":00:00"
         End Select
-        wk3 = sTime
-        FD_Time = wk3
+        FD_Time = sTime
     End Function
 
     '******************************************************************************
@@ -357,7 +352,6 @@ Public Class icom_Win
         Dim i As Short
         Dim s As String
         Dim Othr As ORMsg
-        Dim s1 As Short
         Dim bButton As Long
 
         MsgT.txt = Msg
@@ -367,13 +361,13 @@ Public Class icom_Win
 
         bButton = (CLng(Btn) \ 10) * 10
 
-        If bButton = 10 Then
+        If bButton = Keikoku Then
             MsgT.Icon = 0
-        ElseIf bButton = 20 Then
+        ElseIf bButton = Situmon Then
             MsgT.Icon = 1
-        ElseIf bButton = 30 Then
+        ElseIf bButton = Mate Then
             MsgT.Icon = 2
-        ElseIf bButton = 40 Then
+        ElseIf bButton = Tuuti Then
             MsgT.Icon = 3
         End If
 
@@ -411,9 +405,8 @@ Public Class icom_Win
         ' holds once the dialog closes. Nested or concurrent calls share this state.
         Othr = New ORMsg()
         ScreenOpen(Othr, FM)
-        s1 = MsgT.Ans
 
-        Return s1
+        Return MsgT.Ans
     End Function
 
     Public Shared Sub ScreenOpen(ByVal nFM As System.Windows.Forms.Form, ByVal oFM As System.Windows.Forms.Form)
@@ -1573,11 +1566,11 @@ Err_Msg:
                         wY = Gen(3, i - 1)
                         ' The era year counts from the start year only: 1989/01/07 gives S64/01/07
                         ' and 1989/01/08 gives H01/01/08.
-                        Day_Conv = wY & iRight("0" & (CDbl(Integer.Parse(iLeft(Day_Conv, 4)).ToString) - Integer.Parse(iLeft((Gen(1, i - 1)), 4)) + 1), 2) & Day_Conv.Substring(4)
+                        Day_Conv = wY & iRight("0" & (Integer.Parse(iLeft(Day_Conv, 4)) - Integer.Parse(iLeft((Gen(1, i - 1)), 4)) + 1), 2) & Day_Conv.Substring(4)
                         Exit For
                     ElseIf i = Gen.GetLength(1) - 1 Then
                         wY = Gen(3, i)
-                        Day_Conv = wY & iRight("0" & (CDbl(Integer.Parse(iLeft(Day_Conv, 4)).ToString) - Integer.Parse(iLeft((Gen(1, i)), 4)) + 1), 2) & Day_Conv.Substring(4)
+                        Day_Conv = wY & iRight("0" & (Integer.Parse(iLeft(Day_Conv, 4)) - Integer.Parse(iLeft((Gen(1, i)), 4)) + 1), 2) & Day_Conv.Substring(4)
                     End If
                 Next
                 If cnv = "G" Then
@@ -1594,11 +1587,11 @@ Err_Msg:
                         ' The first two characters of the era name stand where the letter would
                         ' be, so the later substrings start at index 2.
                         wY = iLeft(Gen(2, i - 1), 2)
-                        Day_Conv = wY & iRight("0" & (CDbl(Integer.Parse(iLeft(Day_Conv, 4)).ToString) - Integer.Parse(iLeft((Gen(1, i - 1)), 4)) + 1), 2) & Day_Conv.Substring(4)
+                        Day_Conv = wY & iRight("0" & (Integer.Parse(iLeft(Day_Conv, 4)) - Integer.Parse(iLeft((Gen(1, i - 1)), 4)) + 1), 2) & Day_Conv.Substring(4)
                         Exit For
                     ElseIf i = Gen.GetLength(1) - 1 Then
                         wY = iLeft(Gen(2, i), 2)
-                        Day_Conv = wY & iRight("0" & (CDbl(Integer.Parse(iLeft(Day_Conv, 4)).ToString) - Integer.Parse(iLeft((Gen(1, i)), 4)) + 1), 2) & Day_Conv.Substring(4)
+                        Day_Conv = wY & iRight("0" & (Integer.Parse(iLeft(Day_Conv, 4)) - Integer.Parse(iLeft((Gen(1, i)), 4)) + 1), 2) & Day_Conv.Substring(4)
                     End If
                 Next
                 If cnv = "W" Then
@@ -1616,11 +1609,11 @@ Err_Msg:
                     If Day_Conv < (Gen(1, i)) Then
                         wY = Gen(0, i - 1)
                         ' Era code, two-digit year, month and day: 1989/01/07 becomes "3640107".
-                        Day_Conv = wY & iRight("0" & (CDbl(Integer.Parse(iLeft(Day_Conv, 4)).ToString) - Integer.Parse(iLeft((Gen(1, i - 1)), 4)) + 1), 2) & Day_Conv.Substring(5, 2) & Day_Conv.Substring(8, 2)
+                        Day_Conv = wY & iRight("0" & (Integer.Parse(iLeft(Day_Conv, 4)) - Integer.Parse(iLeft((Gen(1, i - 1)), 4)) + 1), 2) & Day_Conv.Substring(5, 2) & Day_Conv.Substring(8, 2)
                         Exit For
                     ElseIf i = Gen.GetLength(1) - 1 Then
                         wY = Gen(0, i)
-                        Day_Conv = wY & iRight("0" & (CDbl(Integer.Parse(iLeft(Day_Conv, 4)).ToString) - Integer.Parse(iLeft((Gen(1, i)), 4)) + 1), 2) & Day_Conv.Substring(5, 2) & Day_Conv.Substring(8, 2)
+                        Day_Conv = wY & iRight("0" & (Integer.Parse(iLeft(Day_Conv, 4)) - Integer.Parse(iLeft((Gen(1, i)), 4)) + 1), 2) & Day_Conv.Substring(5, 2) & Day_Conv.Substring(8, 2)
                     End If
                 Next
             Case Else
