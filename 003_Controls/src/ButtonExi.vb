@@ -3,7 +3,7 @@ Option Strict On
 
 Partial Public Class ButtonExi
 
-    Dim SPI_SETBEEP As UInt32 = Convert.ToUInt32(2)
+    Dim SPI_SETBEEP As UInt32 = 2
 
     Public Sub New()
         MyBase.New()
